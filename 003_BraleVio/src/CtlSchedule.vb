@@ -74,7 +74,7 @@ Public Class CtlSchedule
                 lblStatus.ColorType = ALabel.EN_COLORTYPE.黄色
                 lblStatusDetail.Text = "他の転送が完了するのを待っています"
 
-            Case DorviRel.ScheduleItem.EN_TRANS_STATUS.エラー
+            Case DorviRel.ScheduleItem.EN_TRANS_STATUS.転送失敗
                 lblStatus.ColorType = ALabel.EN_COLORTYPE.赤
                 lblStatusDetail.Text = m_Schedule.ErrorTitle
 
@@ -82,7 +82,7 @@ Public Class CtlSchedule
                 If m_Schedule.ErrorMsg <> "" Then
                     btnError.Visible = True
                 End If
-            Case DorviRel.ScheduleItem.EN_TRANS_STATUS.転送完了
+            Case DorviRel.ScheduleItem.EN_TRANS_STATUS.転送済
                 lblStatus.ColorType = ALabel.EN_COLORTYPE.灰色
                 lblStatusDetail.Text = "転送は" + m_Schedule.EndTime.ToString("yyyy/MM/dd HH:mm:ss") + "に完了しました。"
                 btnDtEdit.Enabled = False
@@ -110,7 +110,7 @@ Public Class CtlSchedule
 
     Private Sub btnDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDelete.Click
         '進行中のものは削除できない
-        If m_Schedule.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.エラー Or m_Schedule.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.転送待ち Or m_Schedule.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.未転送 Then
+        If m_Schedule.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.転送失敗 Or m_Schedule.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.転送待ち Or m_Schedule.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.未転送 Then
             Dim strMsg As String = "案件番号：{0}" + vbNewLine + "案件名：{1}" + vbNewLine + "この電子成果品は転送されていません。削除してもよろしいですか？"
             If DorviRel.CLog.WriteMessage(DorviRel.CLog.Level.QUESTION, String.Format(strMsg, m_Schedule.EntryData.AGR_NO, m_Schedule.WorkName), "削除確認", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = Windows.Forms.DialogResult.No Then
                 Return
@@ -213,7 +213,7 @@ Public Class CtlSchedule
             ' Only a future time resets the entry to a fresh automatic 未転送 with its error cleared.
             ' A past time keeps the status and error text.
             If m_Schedule.ScheduleStartTime > Now Then
-                m_Schedule.Type = DorviRel.ScheduleItem.EN_TRANS_TYPE.自動転送
+                m_Schedule.Type = DorviRel.ScheduleItem.EN_TRANS_TYPE.時刻指定
                 m_Schedule.ErrorMsg = ""
                 m_Schedule.ErrorTitle = ""
                 m_Schedule.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.未転送

@@ -48,7 +48,7 @@ Public Class ScheduleManage
             ' 起動時にロード直後に転送中フラグが上がっていたら転送はキャンセルされたとみなす
             ' スリープや電源オフなど考えられる
             For Each sc As DorviRel.ScheduleItem In m_ScheduleList.Items
-                If sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.EN_STAT_TRANSFERRING Then
+                If sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.実行中 Then
                     sc.ErrorTitle = "前回の転送中にシステムが終了しました"
                     sc.ErrorMsg = "以下の理由が考えられます。" + vbCr _
                         + "・転送中にPCがシステムダウンした" + vbCr _
@@ -56,7 +56,7 @@ Public Class ScheduleManage
                         + vbCr _
                         + "転送スケジュールの再設定を行ってください。"
 
-                    sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.EN_STAT_ERROR
+                    sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.転送失敗
                     bChangeFlg = True
                 End If
             Next
@@ -103,17 +103,17 @@ Public Class ScheduleManage
         ' never failed for being late.
         For Each sc As DorviRel.ScheduleItem In m_ScheduleList.Items
             ' 定期ファイル配信でかつ、状態がHOLD時（先頭で定期はHOLD）
-            If sc.Type = DorviRel.ScheduleItem.EN_TRANS_TYPE.EN_TYPE_UPLOAD And sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.EN_STAT_HOLD Then
+            If sc.Type = DorviRel.ScheduleItem.EN_TRANS_TYPE.即時 And sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.未転送 Then
                 ' 転送チェック
                 If isTransferring() Is Nothing Then
-                    sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.EN_STAT_TRANSFERRING
+                    sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.実行中
                 Else
-                    sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.EN_STAT_STANDBY
+                    sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.転送待ち
                 End If
                 bChangeFlg = True
             End If
             ' 転送開始時刻になっていてかつ、状態が保留の場合は転送開始
-            If sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.EN_STAT_HOLD And sc.ScheduleStartTime <= Now Then
+            If sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.未転送 And sc.ScheduleStartTime <= Now Then
                 ' DateDiff counts minute boundaries crossed, not elapsed time. 10:00:59 to
                 ' 10:01:00 gives 1 and the item fails, while 10:00:00 to 10:00:59 gives 0 and the
                 ' item starts.
@@ -126,20 +126,20 @@ Public Class ScheduleManage
                         + vbCr + "・サスペンド、スリープモードに移行していた" _
                         + vbCr _
                         + vbCr + "転送スケジュールの再設定を行ってください。"
-                    sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.EN_STAT_ERROR
+                    sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.転送失敗
                 Else
                     ' 転送チェック
                     If isTransferring() Is Nothing Then
-                        sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.EN_STAT_TRANSFERRING
+                        sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.実行中
                     Else
-                        sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.EN_STAT_STANDBY
+                        sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.転送待ち
                     End If
                 End If
                 bChangeFlg = True
             End If
             ' 待機中で転送中がない場合は転送開始
-            If sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.EN_STAT_STANDBY And isTransferring() Is Nothing Then
-                sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.EN_STAT_TRANSFERRING
+            If sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.転送待ち And isTransferring() Is Nothing Then
+                sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.実行中
                 bChangeFlg = True
             End If
         Next
@@ -165,7 +165,7 @@ Public Class ScheduleManage
         ' FileTrans for its AGR_NO.
         For i As Integer = 0 To (m_ScheduleList.Items.Count - 1)
             Dim sc As DorviRel.ScheduleItem = m_ScheduleList.Items.Item(i)
-            If sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.EN_STAT_TRANSFERRING Then
+            If sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.実行中 Then
                 Dim rf As FileTrans = m_TransFuncList.Item(sc.EntryData.AGR_NO)
 
                 ' 実行管理クラスを実行
@@ -179,7 +179,7 @@ Public Class ScheduleManage
         For i As Integer = (m_ScheduleList.Items.Count - 1) To 0 Step -1
             ' Walking from the end keeps the indexes still to visit valid after each removal.
             Dim sc As DorviRel.ScheduleItem = m_ScheduleList.Items.Item(i)
-            If sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.EN_STAT_FINISHED Then
+            If sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.転送済 Then
                 ' 終了なら削除
                 m_ScheduleList.Items.Remove(sc)
                 bChangeFlg = True
@@ -201,7 +201,7 @@ Public Class ScheduleManage
     ''' </summary>
     Public Function isTransferring() As DorviRel.ScheduleItem
         For Each sc As DorviRel.ScheduleItem In m_ScheduleList.Items
-            If sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.EN_STAT_TRANSFERRING Then
+            If sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.実行中 Then
                 Return sc
             End If
         Next
@@ -210,7 +210,7 @@ Public Class ScheduleManage
 
     Public Function isStandby() As DorviRel.ScheduleItem
         For Each sc As DorviRel.ScheduleItem In m_ScheduleList.Items
-            If sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.EN_STAT_STANDBY Then
+            If sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.転送待ち Then
                 Return sc
             End If
         Next
@@ -234,7 +234,7 @@ Public Class ScheduleManage
         Dim sc As DorviRel.ScheduleItem = m_ScheduleList.FindItem(DirectCast(sender, FileTrans).AGR_NO)
         ' FINISHED items are removed from the list by the next Transfer call.
         sc.EndTime = Now
-        sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.EN_STAT_FINISHED
+        sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.転送済
         m_ScheduleList.Save()
         RaiseEvent EndTransfer(sc, DirectCast(sender, FileTrans), e)
     End Sub
@@ -245,7 +245,7 @@ Public Class ScheduleManage
         sc.ErrorMsg = e.Message
         sc.ErrorTitle = "転送中にエラーが発生しました"
         ' Unlike FINISHED items, ERROR items are not removed by Transfer.
-        sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.EN_STAT_ERROR
+        sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.転送失敗
         m_ScheduleList.Save()
 
 

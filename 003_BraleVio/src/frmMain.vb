@@ -81,7 +81,7 @@ Public Class frmMain
 	Private Sub m_ScheduleManager_AddNewSchedule(sc As ScheduleItem) Handles m_ScheduleManager.AddNewSchedule
 		Dim msg As String = "案件番号:" & sc.EntryData.AGR_NO & vbCr & "件名：" & sc.WorkName & vbCr
 
-		If (sc.Type = ScheduleItem.EN_TRANS_TYPE.NOW) Then
+		If (sc.Type = ScheduleItem.EN_TRANS_TYPE.即時) Then
 			msg = msg & "開始時刻：即時転送"
 		Else
 			msg = msg & "開始時刻：" & sc.ScheduleStartTime.ToString("yyyy/MM/dd HH:mm:ss")
@@ -112,9 +112,9 @@ Public Class frmMain
 		End Select
 
 		For Each schedule As ScheduleItem In m_ScheduleManager.ScheduleList.Items
-			If schedule.Status = ScheduleItem.EN_TRANS_STATUS.TRANSFERING Or _
-			schedule.Status = ScheduleItem.EN_TRANS_STATUS.SCHEDULE Or _
-			schedule.Status = ScheduleItem.EN_TRANS_STATUS.NONE Then
+			If schedule.Status = ScheduleItem.EN_TRANS_STATUS.実行中 Or _
+			schedule.Status = ScheduleItem.EN_TRANS_STATUS.転送待ち Or _
+			schedule.Status = ScheduleItem.EN_TRANS_STATUS.未転送 Then
 				' Logoff or shutdown is refused while any item is transferring, scheduled or in
 				' NONE. Failed items do not block it.
 				e.Cancel = True
@@ -145,7 +145,7 @@ Public Class frmMain
 		Dim isKeyProc As Boolean = False
 		For Each sc As ScheduleItem In m_ScheduleManager.ScheduleList.Items
 			'転送スケジュールの有無を確認(転送失敗は無視)
-			If (sc.Status = ScheduleItem.EN_TRANS_STATUS.SCHEDULE Or sc.Status = ScheduleItem.EN_TRANS_STATUS.NONE) Then
+			If (sc.Status = ScheduleItem.EN_TRANS_STATUS.転送待ち Or sc.Status = ScheduleItem.EN_TRANS_STATUS.未転送) Then
 				isKeyProc = True
 			End If
 		Next

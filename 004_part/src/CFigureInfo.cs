@@ -1,6 +1,7 @@
 using System;
 using System.Runtime.InteropServices;
 using System.Collections;
+namespace P21Tester;
 
 /// <summary>
 /// 図形情報を管理するクラス

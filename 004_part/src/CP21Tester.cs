@@ -1,4 +1,5 @@
 using System;
+namespace P21Tester;
 
 /// <summary>
 /// P21カスタムルールチェックツールクラス

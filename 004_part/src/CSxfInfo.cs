@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+namespace P21Tester;
 
 /// <summary>
 /// Holds the layers and figures read from one drawing file and tests user-defined layer names; the
