@@ -28,6 +28,10 @@ Public Class CCorinsTecrisManager
     ''' </summary>
     Private Shared Function LoadMap(ByVal csv_path As String, ByVal key_col As Integer, ByVal value_col As Integer) As Dictionary(Of String, String)
         Dim map As New Dictionary(Of String, String)
+        ' TECRIS passes only the folder of the table (CTargetNode.CheckCorinsOrTecrisMain); its codes are in the same CHK_CORINS.CSV.
+        If IO.Directory.Exists(csv_path) Then
+            csv_path &= "\CHK_CORINS.CSV"
+        End If
         Try
             Using sr As New IO.StreamReader(csv_path, System.Text.Encoding.GetEncoding("shift_jis"))
                 While sr.Peek() > -1

@@ -7,7 +7,8 @@ Public Module CMain
     Public Sub Main()
         ' The count includes this process, so more than one means another copy with the same
         ' process name is running.
-        If Process.GetProcessesByName(Process.GetCurrentProcess.ProcessName).Length > 1 Then
+        ' Under Mono another copy is listed under the runtime's name (mono-sgen), with the program in its command line.
+        If Process.GetProcessesByName(Process.GetCurrentProcess.ProcessName).Length + Process.GetProcessesByName("mono-sgen").Count(Function(p) IO.File.ReadAllText("/proc/" & p.Id & "/cmdline").Contains(Process.GetCurrentProcess.ProcessName & ".exe")) > 1 Then
             MessageBox.Show("同じシステムが既に起動中です", "多重起動禁止")
             Return
         End If

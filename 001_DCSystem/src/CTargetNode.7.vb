@@ -176,7 +176,7 @@ Partial Public Class CTargetNode
                     If pattern = "^$" AndAlso folders.Length <= 3 Then
                         Return True
                     End If
-                    If CUtility.IsMatch(folders(3), pattern) Then
+                    If folders.Length > 3 AndAlso CUtility.IsMatch(folders(3), pattern) Then
                         Return True
                     End If
                 End If

@@ -17,15 +17,24 @@ Public Class CVersionManager
 
         CLog.WriteLine(CLog.Level.Debug, "start")
 
+        ' アドレスが設定されていない場合は確認しない
+        If CEnv.VersionCheckUrl = "" Then
+            Return True
+        End If
+
         Dim published_version As String = ""
         Try
             Using client As New Net.WebClient()
                 client.Encoding = System.Text.Encoding.UTF8
+                client.BaseAddress = New Uri(CEnv.InstallPath & "/").AbsoluteUri
                 ' プロキシ設定がある場合はそれを使う
                 Dim proxy_url As String = ""
                 Dim proxy_port As String = ""
                 If CProxyManager.GetProxy(proxy_url, proxy_port) Then
-                    client.Proxy = New Net.WebProxy(proxy_url, Integer.Parse(proxy_port))
+                    ' The address may come with or without a scheme ("proxy" or "http://proxy").
+                    Dim proxy_uri As New UriBuilder(proxy_url)
+                    proxy_uri.Port = Integer.Parse(proxy_port)
+                    client.Proxy = New Net.WebProxy(proxy_uri.Uri)
                 End If
                 ' 公開バージョンは「;」で始まるコメント行と空行を除いた最初の行
                 For Each line As String In client.DownloadString(CEnv.VersionCheckUrl).Split(New String() {vbCrLf, vbLf}, StringSplitOptions.None)

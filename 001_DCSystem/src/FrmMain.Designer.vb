@@ -52,6 +52,19 @@ Partial Class FrmMain
         Me.ssMain = New System.Windows.Forms.StatusStrip
         Me.sl_xml_filename = New System.Windows.Forms.ToolStripStatusLabel
         Me.fbdSource = New System.Windows.Forms.FolderBrowserDialog
+        Me.components = New System.ComponentModel.Container
+        Me.tpView = New System.Windows.Forms.TabPage
+        Me.scView = New System.Windows.Forms.SplitContainer
+        Me.tvEntry = New System.Windows.Forms.TreeView
+        Me.imlEntry = New System.Windows.Forms.ImageList(Me.components)
+        Me.lvXml = New System.Windows.Forms.ListView
+        Me.pnlLedger = New System.Windows.Forms.Panel
+        Me.btnField = New System.Windows.Forms.Button
+        Me.tpView.SuspendLayout()
+        Me.scView.Panel1.SuspendLayout()
+        Me.scView.Panel2.SuspendLayout()
+        Me.scView.SuspendLayout()
+        Me.pnlLedger.SuspendLayout()
         Me.pnlTop.SuspendLayout()
         Me.pnlLeft.SuspendLayout()
         Me.grpFolder.SuspendLayout()
@@ -121,7 +134,7 @@ Partial Class FrmMain
         Me.grpFolder.Dock = System.Windows.Forms.DockStyle.Fill
         Me.grpFolder.Location = New System.Drawing.Point(3, 3)
         Me.grpFolder.Name = "grpFolder"
-        Me.grpFolder.Size = New System.Drawing.Size(260, 280)
+        Me.grpFolder.Size = New System.Drawing.Size(260, 322)
         Me.grpFolder.TabIndex = 0
         Me.grpFolder.TabStop = False
         Me.grpFolder.Text = "チェックフォルダ"
@@ -133,7 +146,7 @@ Partial Class FrmMain
         Me.flpFolders.FlowDirection = System.Windows.Forms.FlowDirection.TopDown
         Me.flpFolders.Location = New System.Drawing.Point(3, 15)
         Me.flpFolders.Name = "flpFolders"
-        Me.flpFolders.Size = New System.Drawing.Size(254, 262)
+        Me.flpFolders.Size = New System.Drawing.Size(254, 304)
         Me.flpFolders.TabIndex = 0
         Me.flpFolders.WrapContents = False
         '
@@ -143,7 +156,7 @@ Partial Class FrmMain
         Me.grpOption.Controls.Add(Me.chkCIM)
         Me.grpOption.Controls.Add(Me.chkICON)
         Me.grpOption.Dock = System.Windows.Forms.DockStyle.Bottom
-        Me.grpOption.Location = New System.Drawing.Point(3, 283)
+        Me.grpOption.Location = New System.Drawing.Point(3, 325)
         Me.grpOption.Name = "grpOption"
         Me.grpOption.Size = New System.Drawing.Size(260, 40)
         Me.grpOption.TabIndex = 1
@@ -190,9 +203,9 @@ Partial Class FrmMain
         Me.grpItem.Controls.Add(Me.chkItem1)
         Me.grpItem.Controls.Add(Me.chkItem0)
         Me.grpItem.Dock = System.Windows.Forms.DockStyle.Bottom
-        Me.grpItem.Location = New System.Drawing.Point(3, 323)
+        Me.grpItem.Location = New System.Drawing.Point(3, 365)
         Me.grpItem.Name = "grpItem"
-        Me.grpItem.Size = New System.Drawing.Size(260, 179)
+        Me.grpItem.Size = New System.Drawing.Size(260, 137)
         Me.grpItem.TabIndex = 2
         Me.grpItem.TabStop = False
         Me.grpItem.Text = "チェック項目"
@@ -298,6 +311,7 @@ Partial Class FrmMain
         'tabMain
         '
         Me.tabMain.Controls.Add(Me.tpError)
+        Me.tabMain.Controls.Add(Me.tpView)
         Me.tabMain.Dock = System.Windows.Forms.DockStyle.Fill
         Me.tabMain.Location = New System.Drawing.Point(266, 34)
         Me.tabMain.Name = "tabMain"
@@ -354,6 +368,85 @@ Partial Class FrmMain
         Me.chMessage.Text = "メッセージ"
         Me.chMessage.Width = 400
         '
+        'tpView
+        '
+        Me.tpView.Controls.Add(Me.scView)
+        Me.tpView.Location = New System.Drawing.Point(4, 22)
+        Me.tpView.Name = "tpView"
+        Me.tpView.Padding = New System.Windows.Forms.Padding(3)
+        Me.tpView.Size = New System.Drawing.Size(710, 479)
+        Me.tpView.TabIndex = 1
+        Me.tpView.Text = "閲覧"
+        Me.tpView.UseVisualStyleBackColor = True
+        '
+        'scView
+        '
+        Me.scView.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.scView.Location = New System.Drawing.Point(3, 3)
+        Me.scView.Name = "scView"
+        '
+        'scView.Panel1
+        '
+        Me.scView.Panel1.Controls.Add(Me.tvEntry)
+        '
+        'scView.Panel2
+        '
+        Me.scView.Panel2.Controls.Add(Me.lvXml)
+        Me.scView.Panel2.Controls.Add(Me.pnlLedger)
+        Me.scView.Size = New System.Drawing.Size(704, 473)
+        Me.scView.SplitterDistance = 260
+        Me.scView.TabIndex = 0
+        '
+        'tvEntry
+        '
+        Me.tvEntry.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.tvEntry.HideSelection = False
+        Me.tvEntry.ImageIndex = 0
+        Me.tvEntry.ImageList = Me.imlEntry
+        Me.tvEntry.Location = New System.Drawing.Point(0, 0)
+        Me.tvEntry.Name = "tvEntry"
+        Me.tvEntry.SelectedImageIndex = 0
+        Me.tvEntry.Size = New System.Drawing.Size(260, 473)
+        Me.tvEntry.TabIndex = 0
+        '
+        'imlEntry
+        '
+        Me.imlEntry.ColorDepth = System.Windows.Forms.ColorDepth.Depth32Bit
+        Me.imlEntry.ImageSize = New System.Drawing.Size(16, 16)
+        'アイコンは CEntryInfo.IconNumber の順（ROOT, FOLDER, FLOPPY, PHOTO, PDF, LEDGER）。空白の仮の画像
+        Me.imlEntry.Images.AddRange(New System.Drawing.Image() {New System.Drawing.Bitmap(16, 16), New System.Drawing.Bitmap(16, 16), New System.Drawing.Bitmap(16, 16), New System.Drawing.Bitmap(16, 16), New System.Drawing.Bitmap(16, 16), New System.Drawing.Bitmap(16, 16)})
+        '
+        'lvXml
+        '
+        Me.lvXml.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.lvXml.FullRowSelect = True
+        Me.lvXml.GridLines = True
+        Me.lvXml.Location = New System.Drawing.Point(0, 30)
+        Me.lvXml.Name = "lvXml"
+        Me.lvXml.Size = New System.Drawing.Size(440, 443)
+        Me.lvXml.TabIndex = 1
+        Me.lvXml.UseCompatibleStateImageBehavior = False
+        Me.lvXml.View = System.Windows.Forms.View.Details
+        '
+        'pnlLedger
+        '
+        Me.pnlLedger.Controls.Add(Me.btnField)
+        Me.pnlLedger.Dock = System.Windows.Forms.DockStyle.Top
+        Me.pnlLedger.Location = New System.Drawing.Point(0, 0)
+        Me.pnlLedger.Name = "pnlLedger"
+        Me.pnlLedger.Size = New System.Drawing.Size(440, 30)
+        Me.pnlLedger.TabIndex = 0
+        '
+        'btnField
+        '
+        Me.btnField.Enabled = False
+        Me.btnField.Location = New System.Drawing.Point(3, 3)
+        Me.btnField.Name = "btnField"
+        Me.btnField.Size = New System.Drawing.Size(95, 23)
+        Me.btnField.TabIndex = 0
+        Me.btnField.Text = "表示項目"
+        Me.btnField.UseVisualStyleBackColor = True
+        '
         'ssMain
         '
         Me.ssMain.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.sl_xml_filename})
@@ -396,6 +489,11 @@ Partial Class FrmMain
         Me.grpItem.PerformLayout()
         Me.tabMain.ResumeLayout(False)
         Me.tpError.ResumeLayout(False)
+        Me.tpView.ResumeLayout(False)
+        Me.scView.Panel1.ResumeLayout(False)
+        Me.scView.Panel2.ResumeLayout(False)
+        Me.scView.ResumeLayout(False)
+        Me.pnlLedger.ResumeLayout(False)
         Me.ssMain.ResumeLayout(False)
         Me.ssMain.PerformLayout()
         Me.ResumeLayout(False)
@@ -432,4 +530,11 @@ Partial Class FrmMain
     Friend WithEvents ssMain As System.Windows.Forms.StatusStrip
     Friend WithEvents sl_xml_filename As System.Windows.Forms.ToolStripStatusLabel
     Friend WithEvents fbdSource As System.Windows.Forms.FolderBrowserDialog
+    Friend WithEvents tpView As System.Windows.Forms.TabPage
+    Friend WithEvents scView As System.Windows.Forms.SplitContainer
+    Friend WithEvents tvEntry As System.Windows.Forms.TreeView
+    Friend WithEvents imlEntry As System.Windows.Forms.ImageList
+    Friend WithEvents lvXml As System.Windows.Forms.ListView
+    Friend WithEvents pnlLedger As System.Windows.Forms.Panel
+    Friend WithEvents btnField As System.Windows.Forms.Button
 End Class

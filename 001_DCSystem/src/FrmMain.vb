@@ -46,6 +46,8 @@ Public Class FrmMain
             End If
         Next
 
+        ShowEntryTree()
+
     End Sub
 
     ''' <summary>
@@ -54,6 +56,7 @@ Public Class FrmMain
     Private Sub chkFolder_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim chk As CheckBox = CType(sender, CheckBox)
         CType(chk.Tag, CCheckFolderInfo).Checked = chk.Checked
+        ShowEntryTree()
     End Sub
 
     ''' <summary>
@@ -87,7 +90,7 @@ Public Class FrmMain
         Dim target_xml_checks As New List(Of Boolean)
         For Each key As String In CCheckFolderManager.TargetTitleMap.Keys
             Dim info As CCheckFolderInfo = CCheckFolderManager.TargetTitleMap(key)
-            If info.Checked And info.Enable And info.XmlFile <> "" Then
+            If info.Checked And info.Enable And info.XmlFile <> "" And (info.Parent Is Nothing OrElse info.Parent.Checked) Then
                 target_keys.Add(key)
                 target_xml_files.Add(GetXmlRelativePath(info))
                 target_xml_checks.Add(True)
@@ -155,5 +158,121 @@ Public Class FrmMain
         End If
         Return relative_path
     End Function
+
+    ''' <summary>
+    ''' 台帳（一覧表）の元のXMLファイル
+    ''' </summary>
+    Private m_LedgerXmlPath As String = ""
+
+    ''' <summary>
+    ''' 台帳（一覧表）の内容
+    ''' </summary>
+    Private m_LedgerBuilder As CXmlTreeBuilder = Nothing
+
+    ''' <summary>
+    ''' 納品フォルダのエントリツリーを表示する（選択されていないチェックフォルダは表示しない）
+    ''' </summary>
+    Private Sub ShowEntryTree()
+        tvEntry.Nodes.Clear()
+        lvXml.Clear()
+        btnField.Enabled = False
+        Dim entry_manager As New CEntryManager(CEnv.FinalSourceFolderPath)
+        Dim err_list As New List(Of CErrFileInfo)
+        If entry_manager.LoadViewXml(CDeliveryInfo.IndexXmlPath, err_list) AndAlso entry_manager.ReBuildTreeInfo() Then
+            entry_manager.SetTreeView(tvEntry.Nodes)
+            tvEntry.ExpandAll()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' 選んだエントリのXMLファイルの内容を表示し、エントリの行へ移る
+    ''' </summary>
+    Private Sub tvEntry_AfterSelect(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles tvEntry.AfterSelect
+        btnField.Enabled = False
+        Dim entry_info As CEntryInfo = CType(e.Node, CEntryTreeNode).EntryInfo
+        If entry_info Is Nothing OrElse entry_info.GetAncestorXmlFileInfo() Is Nothing Then
+            Return
+        End If
+        Dim xml_path As String = entry_info.GetAncestorXmlFileInfo().FullName
+        Try
+            Dim dom As New Xml.XmlDocument
+            CUtility.XmlLoadSafe(dom, xml_path)
+            Dim xml_tree_builder As New CXmlTreeBuilder
+            xml_tree_builder.Build(dom.DocumentElement)
+            xml_tree_builder.ShowNarrowDownListView(lvXml, entry_info, xml_path)
+        Catch ex As Exception
+            CLog.WriteLine(CLog.Level.ERROR, ex.Message & " xml_path=" & xml_path)
+            lvXml.Clear()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' エントリのダブルクリック：台帳のエントリ（DoubleClick に台帳のXSL名）なら台帳（一覧表）を表示する
+    ''' </summary>
+    Private Sub tvEntry_NodeMouseDoubleClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles tvEntry.NodeMouseDoubleClick
+        Dim entry_info As CEntryInfo = CType(e.Node, CEntryTreeNode).EntryInfo
+        If entry_info Is Nothing OrElse entry_info.DoubleClick = "" OrElse entry_info.GetAncestorXmlFileInfo() Is Nothing Then
+            Return
+        End If
+        ' エントリのXMLファイルを台帳のXSLで BLOCK_INFO / ELEM_INFO のXMLにする
+        m_LedgerXmlPath = entry_info.GetAncestorXmlFileInfo().FullName
+        Try
+            Dim xsl_transform As New Xml.Xsl.XslCompiledTransform()
+            xsl_transform.Load(CFiles.GetViewDir & "\" & entry_info.DoubleClick)
+            Dim memory_stream As New IO.MemoryStream()
+            Using xml_reader As Xml.XmlReader = CUtility.XmlDtdReaderCreateSafe(m_LedgerXmlPath), writer As Xml.XmlWriter = Xml.XmlWriter.Create(memory_stream)
+                xsl_transform.Transform(xml_reader, writer)
+            End Using
+            memory_stream.Position = 0
+            m_LedgerBuilder = New CXmlTreeBuilder
+            m_LedgerBuilder.Build(Xml.XmlReader.Create(memory_stream))
+        Catch ex As Exception
+            CLog.WriteLine(CLog.Level.ERROR, ex.Message & " xml_path=" & m_LedgerXmlPath)
+            Return
+        End Try
+        ShowLedger()
+    End Sub
+
+    ''' <summary>
+    ''' 台帳（一覧表）を表示する（SELECT_FIELD.XML で表示しないとした列は隠す）
+    ''' </summary>
+    Private Sub ShowLedger()
+        Dim select_field_manager As New CSelectFieldManager
+        select_field_manager.Load(m_LedgerXmlPath)
+        m_LedgerBuilder.ShowMatrixListView(lvXml, select_field_manager.Map)
+        btnField.Enabled = True
+    End Sub
+
+    ''' <summary>
+    ''' 台帳の表示項目の選択（SELECT_FIELD.XML に保存する）
+    ''' </summary>
+    Private Sub btnField_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnField.Click
+        Dim select_field_manager As New CSelectFieldManager
+        select_field_manager.Load(m_LedgerXmlPath)
+        Using frm As New FrmSelectField(m_LedgerBuilder.TitleList, select_field_manager.Map)
+            If frm.ShowDialog(Me) = DialogResult.OK Then
+                select_field_manager.Reflect(m_LedgerXmlPath, frm.FieldMap)
+                ShowLedger()
+            End If
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' 画像ファイルへのリンクの行のダブルクリック：そのファイルを開く
+    ''' </summary>
+    Private Sub lvXml_DoubleClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lvXml.DoubleClick
+        If lvXml.SelectedItems.Count = 0 OrElse Not TypeOf lvXml.SelectedItems(0) Is CErrorListViewItem Then
+            Return
+        End If
+        Dim fullpath As String = CType(lvXml.SelectedItems(0), CErrorListViewItem).Fullpath
+        If fullpath = "" Then
+            Return
+        End If
+        Try
+            Process.Start(fullpath)
+        Catch ex As Exception
+            CLog.WriteLine(CLog.Level.ERROR, ex.Message & " fullpath=" & fullpath)
+        End Try
+    End Sub
 
 End Class

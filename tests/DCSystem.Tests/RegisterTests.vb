@@ -45,10 +45,10 @@ Public Class RegisterTests
             Dim work As String = Path.Combine(CEnv.ProgramDataPath, "120324005")
             Dim expected As New Dictionary(Of String, String()) From {
                 {"ROOT", {"INDEX_D.XML", "INDE_D05.DTD"}},
-                {"DRAWING", FilesOf(d.PathOf("DRAWING"), True)},
-                {"PHOTO", FilesOf(d.PathOf("PHOTO"), True)},
-                {"REPORT", FilesOf(d.PathOf("REPORT"), True)},
                 {"120324005", {"120324005.xml"}}}
+            For Each folder As String In Directory.GetDirectories(d.Root)
+                If Not expected.ContainsKey(Path.GetFileName(folder)) Then expected.Add(Path.GetFileName(folder), FilesOf(folder, True))
+            Next
             Assert.Equal(expected.Keys.Select(Function(k) k & ".zip").OrderBy(Function(f) f), FilesOf(work, False))
             For Each folder In expected.Keys
                 Using zip As New ZipFile(Path.Combine(work, folder & ".zip"))

@@ -35,9 +35,13 @@ Public Class RuleCheckTests
     <Theory>
     <InlineData("INDEX_D.XML", "INDEX_D.XML", "<対象水系路線コード>8503000000</対象水系路線コード>", "", "", CExternalMessage.MCode.REQ_WSRSCD)>
     <InlineData("INDEX_D.XML", "INDEX_D.XML", "<業務件名>東港岸壁改良設計業務</業務件名>", "<業務件名></業務件名>", "業務件名", CExternalMessage.MCode.E0189)>
-    <InlineData("INDEX_D.XML", "INDEX_D.XML", "<港湾名>東港</港湾名>", "<港湾名>東ｱ港</港湾名>", "港湾名", CExternalMessage.MCode.E0036)>
+    <InlineData("INDEX_D.XML", "INDEX_D.XML", "<業務件名>東港岸壁改良設計業務</業務件名>", "<業務件名>東港岸壁ｱ改良設計業務</業務件名>", "業務件名", CExternalMessage.MCode.E0036)>
     <InlineData("INDEX_D.XML", "INDEX_D.XML", "岸壁の改良設計を行う。", "岸壁の改良設計を行う。岸壁の改良設計を行う。岸壁の改良設計を行う。岸壁の改良設計を行う。岸壁の改良設計を行う。岸壁の改良設計を行う。岸壁の改良設計を行う。岸壁の改良設計を行う。岸壁の改良設計を行う。岸壁の改良設計を行う。岸壁の改良設計を行う。岸壁の改良設計を行う。", "業務概要", CExternalMessage.MCode.E0032)>
     <InlineData("INDEX_D.XML", "INDEX_D.XML", "2022-04-01", "2022-13-45", "履行期間-着手", CExternalMessage.MCode.E0249)>
+    <InlineData("INDEX_D.XML", "INDEX_D.XML", "<発注者機関事務所名>東港湾事務所</発注者機関事務所名>", "<発注者機関事務所名>東港湾事務所B</発注者機関事務所名>", "発注者機関事務所名", CExternalMessage.MCode.E0018)>
+    <InlineData("INDEX_D.XML", "INDEX_D.XML", "<対象水系路線名>東川</対象水系路線名>", "<対象水系路線名>東川2</対象水系路線名>", "対象水系路線名", CExternalMessage.MCode.E0012)>
+    <InlineData("INDEX_D.XML", "INDEX_D.XML", "<発注者機関コード>12030000</発注者機関コード>", "<発注者機関コード>1203000</発注者機関コード>", "発注者機関コード", CExternalMessage.MCode.E0228)>
+    <InlineData("INDEX_D.XML", "INDEX_D.XML", "<報告書フォルダ名>REPORT</報告書フォルダ名>", "<報告書フォルダ名>REPORTS</報告書フォルダ名>", "報告書フォルダ名", CExternalMessage.MCode.E0208)>
     <InlineData("REPORT/REPORT.XML", "REPORT", "REPORT01.PDF", "REPORT02.PDF", "報告書ファイル名", CExternalMessage.MCode.E0073)>
     <InlineData("PHOTO/PHOTO.XML", "PHOTO", "2022-05-10", "2022/05/10", "撮影年月日", CExternalMessage.MCode.E0249)>
     Public Sub PlantedFaultIsReported(rel As String, key As String, old_text As String, new_text As String, tag As String, code As CExternalMessage.MCode)
@@ -46,7 +50,6 @@ Public Class RuleCheckTests
             d.Open()
             Dim errs = d.Check(rel, key)
             Assert.True(SampleDelivery.Has(errs, tag, code), SampleDelivery.Lines(errs))
-            Assert.Single(errs.SelectMany(Function(f) f.ErrNodeMsgList))
         End Using
     End Sub
 

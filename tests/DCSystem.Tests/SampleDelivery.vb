@@ -29,13 +29,19 @@ Public Class SampleDelivery
         Next
     End Sub
 
-    Public Sub New()
+    ''' <param name="name">folder of tests/data: "delivery" (業務, INDEX_D) or "delivery_c" (工事, INDEX_C)</param>
+    Public Sub New(Optional name As String = "delivery")
+        CopyDir(Path.Combine(DataDir, name), Root)
+    End Sub
+
+    ''' <summary>The folder tests/data, found upwards from the test output.</summary>
+    Public Shared Function DataDir() As String
         Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
         Do Until Directory.Exists(Path.Combine(dir.FullName, "data", "delivery"))
             dir = dir.Parent
         Loop
-        CopyDir(Path.Combine(dir.FullName, "data", "delivery"), Root)
-    End Sub
+        Return Path.Combine(dir.FullName, "data")
+    End Function
 
     Private Shared Sub CopyDir(src As String, dst As String)
         Directory.CreateDirectory(dst)
@@ -65,8 +71,9 @@ Public Class SampleDelivery
         CEnv.ProgramDataPath = Root & "_data"
         CEnv.SourceFolderPath = Root
         CEnv.FinalSourceFolderPath = Root
-        CDeliveryInfo.IndexXmlPath = PathOf("INDEX_D.XML")
+        CDeliveryInfo.IndexXmlPath = Directory.GetFiles(Root, "INDEX_*.XML")(0)
         CExternalMessage.Load()
+        CEnv.ICON_BIMCIM.Clear()
         m_DialogCloser.Start()
         Assert.True(CCheckFolderManager.Init())
         CCheckItemManager.Init()
@@ -79,6 +86,7 @@ Public Class SampleDelivery
     Public Function Check(rel As String, target_key As String, Optional expect_run As Boolean = True) As List(Of CErrFileInfo)
         Dim errs As New List(Of CErrFileInfo)
         Dim rule_manager As New CRuleManager
+        rule_manager.BaseFolderName = CEnv.FinalSourceFolderPath
         Assert.Equal(expect_run, rule_manager.ExecuteCheck(PathOf(rel), errs, Nothing, target_key))
         Return errs
     End Function
@@ -90,7 +98,12 @@ Public Class SampleDelivery
 
     ''' <summary>True when the list holds a message of the given message code on the given tag.</summary>
     Public Shared Function Has(errs As List(Of CErrFileInfo), tag As String, code As CExternalMessage.MCode) As Boolean
-        Dim pattern As String = "^" & Regex.Replace(Regex.Escape(CExternalMessage.Msg(code)), "\\\{\d+}", ".*") & "$"
+        Return Has(errs, tag, code.ToString())
+    End Function
+
+    ''' <summary>The same for a message key of the message table (MCode name, number or string key).</summary>
+    Public Shared Function Has(errs As List(Of CErrFileInfo), tag As String, key As String) As Boolean
+        Dim pattern As String = "^" & Regex.Replace(Regex.Escape(CExternalMessage.Msg(key)), "\\\{\d+}", ".*") & "$"
         Return errs.Any(Function(f) f.ErrNodeMsgList.Any(Function(m) m.TagName = tag AndAlso Regex.IsMatch(m.Message, pattern, RegexOptions.Singleline)))
     End Function
 

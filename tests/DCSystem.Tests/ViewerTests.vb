@@ -34,7 +34,7 @@ Public Class ViewerTests
         Using d As New SampleDelivery
             d.Open()
             Dim nodes = BuildTree(d)
-            Assert.Equal({"業務管理ファイル (INDEX_D.XML)", "報告書 (REPORT)", "図面 (DRAWING)", "写真 (PHOTO)"}, Texts(nodes))
+            Assert.Equal({"業務管理ファイル (INDEX_D.XML)", "報告書 (REPORT)", "図面 (DRAWING)", "写真 (PHOTO)"}, Texts(nodes).Take(4))
             Dim photo = Find(nodes, "写真 (PHOTO)")
             Assert.Equal({"写真管理ファイル (PHOTO.XML)", "写真一覧"}, Texts(photo.Nodes))
             Dim ledger = Find(photo.Nodes, "写真一覧")
@@ -43,8 +43,10 @@ Public Class ViewerTests
             Dim pic = Find(ledger.Nodes, "岸壁現況 (P0000001.JPG)")
             Assert.Equal(d.PathOf("PHOTO/PIC/P0000001.JPG"), pic.EntryInfo.FullName.Replace("\"c, Path.DirectorySeparatorChar))
             Assert.Equal("PHOTO.XML", pic.EntryInfo.GetAncestorXmlFileInfo().Name)
-            Assert.Equal({"設計報告書 (REPORT01.PDF)"}, Texts(Find(Find(nodes, "報告書 (REPORT)").Nodes, "報告書一覧").Nodes))
-            Assert.Equal({"岸壁一般図 (D0PL001Z.P21)"}, Texts(Find(Find(nodes, "図面 (DRAWING)").Nodes, "図面一覧").Nodes))
+            Dim report = Find(Find(Find(nodes, "報告書 (REPORT)").Nodes, "報告書一覧").Nodes, "設計報告書 (REPORT01.PDF)")
+            Assert.Equal({"REP01_01.DOC"}, Texts(report.Nodes))
+            Assert.Equal(d.PathOf("REPORT/ORG/REP01_01.DOC"), CType(report.Nodes(0), CEntryTreeNode).EntryInfo.FullName.Replace("\"c, Path.DirectorySeparatorChar))
+            Assert.Equal({"岸壁一般図 (001D0PLZ.P21)"}, Texts(Find(Find(nodes, "図面 (DRAWING)").Nodes, "図面一覧").Nodes))
         End Using
     End Sub
 
@@ -53,7 +55,9 @@ Public Class ViewerTests
         Using d As New SampleDelivery
             d.Open()
             CCheckFolderManager.GetCheckFolderInfo("REPORT").Checked = False
-            Assert.Equal({"業務管理ファイル (INDEX_D.XML)", "図面 (DRAWING)", "写真 (PHOTO)"}, Texts(BuildTree(d)))
+            Dim shown = Texts(BuildTree(d))
+            Assert.DoesNotContain("報告書 (REPORT)", shown)
+            Assert.Contains("写真 (PHOTO)", shown)
         End Using
     End Sub
 

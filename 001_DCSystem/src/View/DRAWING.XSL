@@ -1,5 +1,6 @@
 <?xml version="1.0" encoding="UTF-8"?>
-<!-- DRAWING.XML から図面ごとのエントリ（ROOT_INFO / DIR_INFO / FILE_INFO）を作る。 -->
+<!-- DRAWING.XML から図面一覧のエントリ（ROOT_INFO / DIR_INFO / FILE_INFO）を作る。一覧（DIR_INFO）は台帳のエントリ（double_click に台帳のXSL）。
+     target_tag と id は、内容の一覧で何番目のそのタグの行へ移るかを表す。-->
 <xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform">
 	<xsl:output method="xml" encoding="UTF-8"/>
 	<xsl:template match="/">

@@ -1,0 +1,15 @@
+<?xml version="1.0" encoding="UTF-8"?>
+<!-- MEET.XML から打合せ簿一覧のエントリ（ROOT_INFO / DIR_INFO / FILE_INFO）を作る。一覧（DIR_INFO）は台帳のエントリ（double_click に台帳のXSL）。
+     target_tag と id は、内容の一覧で何番目のそのタグの行へ移るかを表す。オリジナルファイルは ORG にある。 -->
+<xsl:stylesheet version="1.0" xmlns:xsl="http://www.w3.org/1999/XSL/Transform">
+	<xsl:output method="xml" encoding="UTF-8"/>
+	<xsl:template match="/">
+		<ROOT_INFO base_tag="meetdata">
+			<DIR_INFO target="" title="打合せ簿一覧" target_tag="打合せ簿名" double_click="LEDGER.XSL">
+				<xsl:for-each select="/meetdata/打合せ簿情報">
+					<FILE_INFO target_tag="打合せ簿オリジナルファイル名" id="{position()}" sub_dir="ORG" title="{打合せ簿名}"><xsl:value-of select="打合せ簿オリジナルファイル名"/></FILE_INFO>
+				</xsl:for-each>
+			</DIR_INFO>
+		</ROOT_INFO>
+	</xsl:template>
+</xsl:stylesheet>
