@@ -24,6 +24,7 @@ Partial Class FrmMain
     Private Sub InitializeComponent()
         Me.pnlTop = New System.Windows.Forms.Panel
         Me.btnCheck = New System.Windows.Forms.Button
+        Me.btnRegister = New System.Windows.Forms.Button
         Me.txtFolder = New System.Windows.Forms.TextBox
         Me.btnOpen = New System.Windows.Forms.Button
         Me.pnlLeft = New System.Windows.Forms.Panel
@@ -78,6 +79,7 @@ Partial Class FrmMain
         'pnlTop
         '
         Me.pnlTop.Controls.Add(Me.btnCheck)
+        Me.pnlTop.Controls.Add(Me.btnRegister)
         Me.pnlTop.Controls.Add(Me.txtFolder)
         Me.pnlTop.Controls.Add(Me.btnOpen)
         Me.pnlTop.Dock = System.Windows.Forms.DockStyle.Top
@@ -97,6 +99,17 @@ Partial Class FrmMain
         Me.btnCheck.Text = "チェック実行"
         Me.btnCheck.UseVisualStyleBackColor = True
         '
+        'btnRegister
+        '
+        Me.btnRegister.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btnRegister.Enabled = False
+        Me.btnRegister.Location = New System.Drawing.Point(776, 6)
+        Me.btnRegister.Name = "btnRegister"
+        Me.btnRegister.Size = New System.Drawing.Size(95, 23)
+        Me.btnRegister.TabIndex = 3
+        Me.btnRegister.Text = "転送登録"
+        Me.btnRegister.UseVisualStyleBackColor = True
+        '
         'txtFolder
         '
         Me.txtFolder.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
@@ -104,7 +117,7 @@ Partial Class FrmMain
         Me.txtFolder.Location = New System.Drawing.Point(113, 8)
         Me.txtFolder.Name = "txtFolder"
         Me.txtFolder.ReadOnly = True
-        Me.txtFolder.Size = New System.Drawing.Size(758, 19)
+        Me.txtFolder.Size = New System.Drawing.Size(657, 19)
         Me.txtFolder.TabIndex = 1
         '
         'btnOpen
@@ -504,6 +517,7 @@ Partial Class FrmMain
     Friend WithEvents btnOpen As System.Windows.Forms.Button
     Friend WithEvents txtFolder As System.Windows.Forms.TextBox
     Friend WithEvents btnCheck As System.Windows.Forms.Button
+    Friend WithEvents btnRegister As System.Windows.Forms.Button
     Friend WithEvents pnlLeft As System.Windows.Forms.Panel
     Friend WithEvents grpFolder As System.Windows.Forms.GroupBox
     Friend WithEvents flpFolders As System.Windows.Forms.FlowLayoutPanel

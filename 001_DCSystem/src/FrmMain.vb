@@ -23,6 +23,7 @@ Public Class FrmMain
         CDeliveryInfo.IndexXmlPath = ""
         CUtility.GetIndexXml(index_file)
         CDeliveryInfo.IndexXmlPath = index_file
+        btnRegister.Enabled = (index_file <> "")
 
         lvError.Items.Clear()
         flpFolders.Controls.Clear()
@@ -65,6 +66,15 @@ Public Class FrmMain
     Private Sub chkItem_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkItem0.CheckedChanged, chkItem1.CheckedChanged, chkItem2.CheckedChanged, chkItem3.CheckedChanged, chkItem4.CheckedChanged, chkItem5.CheckedChanged, chkItem6.CheckedChanged
         Dim chk As CheckBox = CType(sender, CheckBox)
         CCheckItemManager.SelectedMap(CType(chk.Tag, CCheckItemManager.ItemKind)) = chk.Checked
+    End Sub
+
+    ''' <summary>
+    ''' 開いている電子納品の転送登録（常駐プログラムがサーバへ転送する）
+    ''' </summary>
+    Private Sub btnRegister_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRegister.Click
+        Using dlg As New FrmRegister(New CMediaManageInfo)
+            dlg.ShowDialog(Me)
+        End Using
     End Sub
 
     ''' <summary>

@@ -66,6 +66,7 @@ Partial Class FrmRegister
         '
         'lblItemNo
         '
+        Me.lblItemNo.AutoSize = True
         Me.lblItemNo.Location = New System.Drawing.Point(130, 15)
         Me.lblItemNo.Name = "lblItemNo"
         Me.lblItemNo.Size = New System.Drawing.Size(330, 12)
@@ -82,6 +83,7 @@ Partial Class FrmRegister
         '
         'lblWorkName
         '
+        Me.lblWorkName.AutoSize = True
         Me.lblWorkName.Location = New System.Drawing.Point(130, 41)
         Me.lblWorkName.Name = "lblWorkName"
         Me.lblWorkName.Size = New System.Drawing.Size(330, 12)

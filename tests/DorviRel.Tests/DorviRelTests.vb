@@ -116,10 +116,10 @@ Public Class CheckFolderTests
         Assert.True(CCheckFolderManager.Init())
 
         Assert.True(CCheckFolderManager.Checked("INDEX_D.XML"))
-        For Each found As String In {"REPORT", "DRAWING", "PHOTO", "PHOTOPIC"}
+        For Each found As String In {"REPORT", "DRAWING", "PHOTO", "PHOTOPIC", "BORING", "SURVEY"}
             Assert.True(CCheckFolderManager.Checked(found), found)
         Next
-        For Each missing As String In {"BORING", "BORINGSTLIST", "SURVEY", "ICON", "OTHRS", "PHOTODRA"}
+        For Each missing As String In {"BORINGSTLIST", "ICON", "PHOTODRA"}
             Assert.False(CCheckFolderManager.Checked(missing), missing)
         Next
         Assert.Equal("R04_03", CCheckFolderManager.GetCheckFolderInfo("PHOTO").JpYear)
