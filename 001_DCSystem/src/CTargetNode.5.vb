@@ -305,9 +305,9 @@ Partial Public Class CTargetNode
 		Dim ref_node_list = Me.m_CurrentCheckFunc.GetRefNodeList(arg2)
 		Dim ref_err_arg_key4 As String = CExternalMessage.Msg(err_arg_key4)		'「設計照査」
 		Dim arg3 As String = err_arg_key3	'  "(施工)"を追加
-		' The third argument is appended as a literal folder segment. Folder "F1/F2", referenced
-		' value "P" and argument "S" give F1\F2\P\S.
-		Dim sub_folder As String = folder.Replace("/", "\") & "\" & ref_node_list(0).Value & "\" & arg3  '「施工/工種別出来高管理資料\前工種(施工)」
+		' The third argument is appended to the referenced folder name. Folder "F1/F2", referenced
+		' value "P" and argument "S" give F1\F2\PS.
+		Dim sub_folder As String = folder.Replace("/", "\") & "\" & ref_node_list(0).Value & arg3  '「施工/工種別出来高管理資料\前工種(施工)」
 
 		Dim target_xml_filename As String = Me.TargetNodeManager.TargetXmlFilename
 		Dim full_path As String = System.IO.Directory.GetParent(target_xml_filename).Parent.Parent.FullName & "\" & sub_folder &

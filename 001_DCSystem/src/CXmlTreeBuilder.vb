@@ -324,7 +324,7 @@ NEXT_PROC:
         Next
 
         If jump_item > 0 Then
-            target_list_view.EnsureVisible(jump_item)
+            target_list_view.EnsureVisible(jump_item - 1)
         End If
 
         target_list_view.AutoResizeColumns(ColumnHeaderAutoResizeStyle.HeaderSize)

@@ -658,6 +658,7 @@ Public Class CMediaManageInfo
             'TBL_ENTRYSTATE
             xelem = newXml.CreateElement("TBL_ENTRYSTATE")
             xelem.SetAttribute("STATE_ID", "")
+            entryElem.AppendChild(xelem)
         Catch ex As Exception
             ' Failures are shown through CLog and reported as False rather than thrown, so callers
             ' must check the return value.

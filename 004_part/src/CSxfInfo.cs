@@ -107,7 +107,7 @@ public class CSxfInfo
         int result = 0;
 
         // SJISコードの2バイト文字のチェック
-        string sjis_code = " !#$%&'()*+,-./0123456789:;<=>?@ABCDEFGHIJKLMNOPQRSTUVWXYZ[\\]^_abcdefghijklmnopqrstuvwxyz{|}~｢｢｣､･ｦｨｨｩｪｫｬｭｮｯｰｲｳｳｴｵｶｷｸｹｺｻｼｽｾｿﾀﾁﾂﾄﾅﾅﾆﾇﾈﾉﾊﾌﾌﾎﾏﾏﾐﾒﾒﾓﾕﾕﾗﾗﾘﾙﾚﾛﾜﾝﾞﾟ";
+        string sjis_code = " !#$%&'()*+,-./0123456789:;<=>?@ABCDEFGHIJKLMNOPQRSTUVWXYZ[\\]^_abcdefghijklmnopqrstuvwxyz{|}~｡｢｣､･ｦｧｨｩｪｫｬｭｮｯｰｱｲｳｴｵｶｷｸｹｺｻｼｽｾｿﾀﾁﾂﾃﾄﾅﾆﾇﾈﾉﾊﾋﾌﾍﾎﾏﾐﾑﾒﾓﾔﾕﾖﾗﾘﾙﾚﾛﾜﾝﾞﾟ";
 
         // レイヤー名の文字数回繰り返し
         for (int i = 0; i < user_definition.Length; i++)
@@ -153,7 +153,7 @@ public class CSxfInfo
     {
         // An empty name passes, since the loop never runs.
         bool return_check_flag = true;
-        string check_letter = " !#$%&'()*+,-./:;<=>?@[\\]^_{|}~｢｢｣､･ｦｨｨｩｪｫｬｭｮｯｰｲｳｳｴｵｶｷｸｹｺｻｼｽｾｿﾀﾁﾂﾄﾅﾅﾆﾇﾈﾉﾊﾌﾌﾎﾏﾏﾐﾒﾒﾓﾕﾕﾗﾗﾘﾙﾚﾛﾜﾝﾞﾟ０１２３４５６７８９ＡＢＣＤＥＦＧＨＩＪＫＬＭＮＯＰＱＲＳＴＵＶＷＸＹＺａｂｃｄｅｆｇｈｉｊｋｌｍｎｏｐｑｒｓｔｕｖｗｘｙｚ";
+        string check_letter = " !#$%&'()*+,-./:;<=>?@[\\]^_{|}~｡｢｣､･ｦｧｨｩｪｫｬｭｮｯｰｱｲｳｴｵｶｷｸｹｺｻｼｽｾｿﾀﾁﾂﾃﾄﾅﾆﾇﾈﾉﾊﾋﾌﾍﾎﾏﾐﾑﾒﾓﾔﾕﾖﾗﾘﾙﾚﾛﾜﾝﾞﾟ０１２３４５６７８９ＡＢＣＤＥＦＧＨＩＪＫＬＭＮＯＰＱＲＳＴＵＶＷＸＹＺａｂｃｄｅｆｇｈｉｊｋｌｍｎｏｐｑｒｓｔｕｖｗｘｙｚ";
         // レイヤー名の文字数回繰り返し
         for (int i = 0; i < user_definition.Length; i++)
         {

@@ -145,7 +145,7 @@ public class CTestSxfInfo
         int byte_count = 0;
 
         // 1バイトとして数える文字
-        string single_byte_letters = " !#$%&'()*+,-./0123456789:;<=>?@ABCDEFGHIJKLMNOPQRSTUVWXYZ[\\]^_abcdefghijklmnopqrstuvwxyz{|}~｢｢｣､･ｦｨｨｩｪｫｬｭｮｯｰｲｳｳｴｵｶｷｸｹｺｻｼｽｾｿﾀﾁﾂﾄﾅﾅﾆﾇﾈﾉﾊﾌﾌﾎﾏﾏﾐﾒﾒﾓﾕﾕﾗﾗﾘﾙﾚﾛﾜﾝﾞﾟ";
+        string single_byte_letters = " !#$%&'()*+,-./0123456789:;<=>?@ABCDEFGHIJKLMNOPQRSTUVWXYZ[\\]^_abcdefghijklmnopqrstuvwxyz{|}~｡｢｣､･ｦｧｨｩｪｫｬｭｮｯｰｱｲｳｴｵｶｷｸｹｺｻｼｽｾｿﾀﾁﾂﾃﾄﾅﾆﾇﾈﾉﾊﾋﾌﾍﾎﾏﾐﾑﾒﾓﾔﾕﾖﾗﾘﾙﾚﾛﾜﾝﾞﾟ";
 
         // 1文字ずつ調べる
         for (int pos = 0; pos < user_definition.Length; pos++)
@@ -181,7 +181,7 @@ public class CTestSxfInfo
     {
         // An empty name passes, since the loop never runs.
         bool is_valid = true;
-        string invalid_letters = " !#$%&'()*+,-./:;<=>?@[\\]^_{|}~｢｢｣､･ｦｨｨｩｪｫｬｭｮｯｰｲｳｳｴｵｶｷｸｹｺｻｼｽｾｿﾀﾁﾂﾄﾅﾅﾆﾇﾈﾉﾊﾌﾌﾎﾏﾏﾐﾒﾒﾓﾕﾕﾗﾗﾘﾙﾚﾛﾜﾝﾞﾟ０１２３４５６７８９ＡＢＣＤＥＦＧＨＩＪＫＬＭＮＯＰＱＲＳＴＵＶＷＸＹＺａｂｃｄｅｆｇｈｉｊｋｌｍｎｏｐｑｒｓｔｕｖｗｘｙｚ";
+        string invalid_letters = " !#$%&'()*+,-./:;<=>?@[\\]^_{|}~｡｢｣､･ｦｧｨｩｪｫｬｭｮｯｰｱｲｳｴｵｶｷｸｹｺｻｼｽｾｿﾀﾁﾂﾃﾄﾅﾆﾇﾈﾉﾊﾋﾌﾍﾎﾏﾐﾑﾒﾓﾔﾕﾖﾗﾘﾙﾚﾛﾜﾝﾞﾟ０１２３４５６７８９ＡＢＣＤＥＦＧＨＩＪＫＬＭＮＯＰＱＲＳＴＵＶＷＸＹＺａｂｃｄｅｆｇｈｉｊｋｌｍｎｏｐｑｒｓｔｕｖｗｘｙｚ";
 
         // Unlike the main class, this loop does not stop at the first bad character, but the
         // outcome is the same because the flag only ever goes from true to false.

@@ -63,6 +63,17 @@ Public Class ScheduleTests
     End Sub
 
     <Fact>
+    Public Sub Update_StartsItemLessThanAMinuteLateAcrossAMinuteBoundary()
+        If Now.Second >= 50 Then Threading.Thread.Sleep(11000)
+        ' One second before the current minute began: under a minute late, one minute boundary crossed.
+        Dim start As Date = Now.Date.AddHours(Now.Hour).AddMinutes(Now.Minute).AddSeconds(-1)
+        SaveSchedule(Item("E", Ty.時刻指定, St.未転送, start))
+        Dim scm As New ScheduleManage
+        Assert.True(scm.Update())
+        Assert.Equal(St.実行中, scm.ScheduleList.FindItem("E").Status)
+    End Sub
+
+    <Fact>
     Public Sub Transfer_UploadsWorkFolderToServerAndRemovesItem()
         Dim data(300000) As Byte
         Call New Random(3).NextBytes(data)

@@ -57,6 +57,9 @@ Public Class RegisterTests
                 End Using
             Next
 
+            Dim entry_xml As XDocument = XDocument.Load(d.PathOf("120324005/120324005.xml"))
+            Assert.Equal({"TBL_ENTRYDATA", "TBL_STORAGETERM", "TBL_ENTRYSTATE"}, entry_xml.Root.Elements().Select(Function(x) x.Name.LocalName))
+
             Dim list As New ScheduleList
             Assert.True(list.Load())
             Dim item As ScheduleItem = Assert.Single(list.Items)

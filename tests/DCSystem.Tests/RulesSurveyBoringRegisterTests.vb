@@ -88,6 +88,20 @@ Public Class RulesSurveyBoringRegisterTests
     End Sub
 
     <Fact>
+    Public Sub GrndtstOrgFilenameWithFourArgumentsAppendsTheThirdToTheReferencedFolder()
+        Using d As New SampleDelivery
+            Directory.CreateDirectory(d.PathOf("BORING/TEST/P-1(施工)"))
+            File.WriteAllText(d.PathOf("BORING/TEST/P-1(施工)/GT000001.PDF"), "x")
+            d.Open()
+            Dim manager As New CTargetNodeManager With {.TargetXmlFilename = d.PathOf("BORING/TEST/GRNDTST.XML")}
+            Dim err As New CErrFileInfo
+            manager.TraverseXml(CUtility.XmlDtdReaderCreateSafe(manager.TargetXmlFilename), err)
+            manager.CheckNode("試験成績書ファイル名").SpecialCheck(Nothing, "CheckGrndtstOrgFilename(BORING/TEST,計画地点番号,(施工),FILE_NOT_IN_FOLDER)", err)
+            Assert.Equal(0, err.ErrNodeMsgCount)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub RegisterFaultsAreReported()
         Using d As New SampleDelivery
             d.Edit("PHOTO/REGISTER/REGISTER.XML", "<シリアル番号>1<", "<シリアル番号>01<")

@@ -66,6 +66,7 @@ public class P21TesterTests
     [Theory]
     [InlineData("D-STR-ＡＢＣ", true)]     // full-width Latin in the user-defined part
     [InlineData("D-STR-ｱｲｳ", true)]       // half-width kana
+    [InlineData("D-STR-ｱ", true)]         // every half-width kana, ｱ too
     [InlineData("D-STR-CL-", true)]       // empty user-defined part
     [InlineData("X-STR-A1", true)]        // no such responsibility
     [InlineData("D-MEC-A1", true)]        // object of another work kind
@@ -86,6 +87,13 @@ public class P21TesterTests
     public void FigureRules(string feature, string expected)
     {
         Assert.Equal(expected, Check(feature));
+    }
+
+    [Fact]
+    public void HalfWidthKanaCountsOneByteAndIsRefused()
+    {
+        Assert.Equal(4, new CSxfInfo().CheckUserdefinitionByte("ｱ｡ﾃA"));
+        Assert.False(new CSxfInfo().CheckUserdefinitionString("Aｱ"));
     }
 
     [Fact]
