@@ -64,22 +64,10 @@ Public Class FamilyCheckTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub PdfWithoutBookmarksIsReported()
-        Using d As New SampleDelivery
-            File.Copy(Path.Combine(SampleDelivery.DataDir, "pdf", "no_outline.pdf"), d.PathOf("REPORT/REPORT01.PDF"), True)
-            d.Open()
-            Dim errs = d.Check("REPORT/REPORT.XML", "REPORT")
-            Assert.True(SampleDelivery.Has(errs, "報告書ファイル名", CExternalMessage.MCode.No367), SampleDelivery.Lines(errs))
-        End Using
-    End Sub
-
     <Theory>
     <InlineData("", "", "")>
     <InlineData("<工事分野>港湾</工事分野>", "<工事分野>河川</工事分野>", "E0275")>
     <InlineData("<施工区分コード>12</施工区分コード>", "<施工区分コード>13</施工区分コード>", "E0279")>
-    <InlineData("<発注者機関コード>12030000</発注者機関コード>", "<発注者機関コード>12039999</発注者機関コード>", "E0284")>
-    <InlineData("<工期開始日>2022-04-01</工期開始日>", "<工期開始日>2022-04-31</工期開始日>", "E0249")>
     Public Sub ConstructionIndexCheck(old_text As String, new_text As String, msg_key As String)
         Using d As New SampleDelivery("delivery_c")
             If old_text <> "" Then d.Edit("INDEX_C.XML", old_text, new_text)

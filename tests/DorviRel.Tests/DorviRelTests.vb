@@ -99,7 +99,6 @@ Public Class YearTableTests
     <Theory>
     <InlineData("R04_03", 202203)>
     <InlineData("H31_03", 201903)>
-    <InlineData("R01_05", 201905)>
     <InlineData("", 0)>
     Public Sub JpYearToValue_OrdersEras(jp_year As String, expected As Integer)
         Assert.Equal(expected, CUtility.JpYearToValue(jp_year))

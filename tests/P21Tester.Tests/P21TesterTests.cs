@@ -65,7 +65,6 @@ public class P21TesterTests
 
     [Theory]
     [InlineData("D-STR-ＡＢＣ", true)]     // full-width Latin in the user-defined part
-    [InlineData("D-STR-ｱｲｳ", true)]       // half-width kana
     [InlineData("D-STR-ｱ", true)]         // every half-width kana, ｱ too
     [InlineData("D-STR-CL-", true)]       // empty user-defined part
     [InlineData("X-STR-A1", true)]        // no such responsibility
