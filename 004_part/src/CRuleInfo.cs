@@ -53,6 +53,18 @@ public class CRuleInfo
     [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
     public bool IsExistLayerName(string target_layer_name, int substring_num)
     {
+        // レイヤー名が存在するかを返却する
+        return m_LayerNames.Contains(target_layer_name.Substring(0, GetPrefixLength(target_layer_name, substring_num)));
+    }
+
+    /// <summary>
+    /// 接頭語（substring_num番目の区切り"-"の前まで）の長さを取得する
+    /// </summary>
+    /// <param name="target_layer_name">レイヤー名</param>
+    /// <param name="substring_num">区切り数</param>
+    /// <returns>接頭語の長さ</returns>
+    public static int GetPrefixLength(string target_layer_name, int substring_num)
+    {
         // Counts only the characters before the n-th hyphen, half-width or full-width; for "A-B-C"
         // with 2 the prefix is "A-B".
         int count = 0;
@@ -73,8 +85,7 @@ public class CRuleInfo
             target_length++;
         }
 
-        // レイヤー名が存在するかを返却する
-        return m_LayerNames.Contains(target_layer_name.Substring(0, target_length));
+        return target_length;
     }
 
     /// <summary>

@@ -470,22 +470,6 @@ public class CTestSxfInfo
     }
 
     /// <summary>
-    /// 接頭語（n番目の"-"の前まで）の長さを取得する
-    /// </summary>
-    private static int GetPrefixLength(string layer_name, int substring_num)
-    {
-        int count = 0;
-        for (int i = 0; i < layer_name.Length; i++)
-        {
-            if (layer_name[i] == '-' && ++count == substring_num)
-            {
-                return i;
-            }
-        }
-        return layer_name.Length;
-    }
-
-    /// <summary>
     /// ユーザー定義が正しいかを検証する（空でなく、使えない文字がなく、バイト数が上限以内）
     /// </summary>
     private bool IsValidUserdefinition(string user_definition)
@@ -513,12 +497,12 @@ public class CTestSxfInfo
             int prefix_length = -1;
             if (rule.IsExistLayerName(layer_name, 3))
             {
-                prefix_length = GetPrefixLength(layer_name, 3);
+                prefix_length = CRuleInfo.GetPrefixLength(layer_name, 3);
             }
             // 工種の図面オブジェクトの後ろに作図要素をユーザー定義した新規レイヤー
             else if (parts.Length > 2 && parts[0].Length == 1 && CRuleInfo.RESPONSIBILITY.Contains(parts[0]) && objects != null && objects.Contains(parts[1]))
             {
-                prefix_length = GetPrefixLength(layer_name, 2);
+                prefix_length = CRuleInfo.GetPrefixLength(layer_name, 2);
             }
 
             if (prefix_length < 0 || (prefix_length < layer_name.Length && !IsValidUserdefinition(original_name.Substring(prefix_length + 1))))
@@ -533,7 +517,7 @@ public class CTestSxfInfo
             List<CFigureInfo> rule_figures = null;
             if (m_IndexLayerMap.TryGetValue(pair.Key, out layer_name))
             {
-                rule_figures = rule.GetFigures(layer_name.Substring(0, GetPrefixLength(layer_name, 3)));
+                rule_figures = rule.GetFigures(layer_name.Substring(0, CRuleInfo.GetPrefixLength(layer_name, 3)));
             }
             // ルールにないレイヤー（新規レイヤー）の線色・種線は問わない
             if (rule_figures == null)
