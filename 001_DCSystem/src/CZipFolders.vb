@@ -57,6 +57,10 @@ Public Class CZipFolders
     ReadOnly Property sourceDirectory(ByVal index As Integer) As String
         Get
             ' The trailing backslash is stripped so joining with "\" never doubles it.
+            ' ROOT is the delivery folder itself (Zip takes only its top-level xml and dtd files).
+            If Name(index) = "ROOT" Then
+                Return CEnv.PathEndsWithoutBackslash(CEnv.FinalSourceFolderPath)
+            End If
             Return CEnv.PathEndsWithoutBackslash(CEnv.FinalSourceFolderPath) & "\" & Name(index)
         End Get
     End Property

@@ -96,20 +96,16 @@ Public Class FrmRegister
 
         btnRegister.Enabled = False
         btnCancel.Enabled = False
+        Dim registered As Boolean
         Try
-            If rdoNow.Checked Then
-                If Not Register(ScheduleItem.EN_TRANS_TYPE.即時, Now) Then
-                    Return
-                End If
-            Else
-                If Not Register(ScheduleItem.EN_TRANS_TYPE.時刻指定, dtpStart.Value) Then
-                    Return
-                End If
-            End If
+            registered = If(rdoNow.Checked, Register(ScheduleItem.EN_TRANS_TYPE.即時, Now), Register(ScheduleItem.EN_TRANS_TYPE.時刻指定, dtpStart.Value))
         Finally
             btnRegister.Enabled = True
             btnCancel.Enabled = True
         End Try
+        If Not registered Then
+            Return
+        End If
         Me.DialogResult = DialogResult.OK
         Me.Close()
     End Sub
@@ -195,14 +191,8 @@ Public Class FrmRegister
         m_ZipFolders = New CZipFolders()
         m_ZipFolders.MakeZipFolder()
         For i As Integer = 0 To m_ZipFolders.Count - 1
-            Dim ok As Boolean
-            If m_ZipFolders(i) = "ROOT" Then
-                '納品フォルダ直下の xml と dtd
-                ok = m_ZipFolders.Zip(m_ZipFolders.zipFileName(i), CEnv.PathEndsWithoutBackslash(CEnv.FinalSourceFolderPath), False)
-            Else
-                ok = m_ZipFolders.Zip(m_ZipFolders.zipFileName(i), m_ZipFolders.sourceDirectory(i), True)
-            End If
-            If Not ok Then
+            ' ROOT は納品フォルダ直下の xml と dtd のみ（サブフォルダを含めない）
+            If Not m_ZipFolders.Zip(m_ZipFolders.zipFileName(i), m_ZipFolders.sourceDirectory(i), m_ZipFolders(i) <> "ROOT") Then
                 ShowWarning("「" & m_ZipFolders(i) & "」のZIP化に失敗しました。")
                 Return False
             End If
