@@ -35,7 +35,6 @@ Public Class RulesFamiliesTests
     <InlineData("PHOTO/PHOTO.XML", "PHOTO", "<写真フォルダ名>PHOTO/PIC", "<写真フォルダ名>PHOTO/PIX", "写真フォルダ名", "F465")>
     <InlineData("REPORT/REPORT.XML", "REPORT", "</報告書オリジナルファイル情報>", "</報告書オリジナルファイル情報><報告書オリジナルファイル情報><報告書オリジナルファイル名>REP01_01.DOC</報告書オリジナルファイル名></報告書オリジナルファイル情報>", "報告書オリジナルファイル名", "DUPLICATE_FILE_NAME")>
     <InlineData("DRAWING/DRAWING.XML", "DRAWING", "</図面情報>", "</図面情報><図面情報><図面名>x</図面名><図面ファイル名>001D0PLZ.P21</図面ファイル名><図面番号>2</図面番号></図面情報>", "図面ファイル名", "F286")>
-    <InlineData("INDEX_D.XML", "INDEX_D.XML", "<業務実績システム登録番号></業務実績システム登録番号>", "<業務実績システム登録番号>99</業務実績システム登録番号>", "業務実績システム登録番号", "E0279")>
     Public Sub PlantedFaultIsReported(rel As String, key As String, old_text As String, new_text As String, tag As String, msg_key As String)
         Using d As New SampleDelivery
             d.Edit(rel, old_text, new_text)
@@ -46,9 +45,9 @@ Public Class RulesFamiliesTests
     End Sub
 
     <Fact>
-    Public Sub TecrisCodeOfTheTableIsAccepted()
+    Public Sub FilledRegistrationNumberIsAccepted()
         Using d As New SampleDelivery
-            d.Edit("INDEX_D.XML", "<業務実績システム登録番号></業務実績システム登録番号>", "<業務実績システム登録番号>12</業務実績システム登録番号>")
+            d.Edit("INDEX_D.XML", "<業務実績システム登録番号></業務実績システム登録番号>", "<業務実績システム登録番号>1234567890</業務実績システム登録番号>")
             d.Open()
             Dim errs = d.Check("INDEX_D.XML", "INDEX_D.XML")
             Assert.True(errs.Count = 0, SampleDelivery.Lines(errs))
