@@ -37,6 +37,11 @@ Public Class FrmRegister
     ''' 画面表示：サーバのマスタと登録済み情報から初期値を表示する
     ''' </summary>
     Private Sub FrmRegister_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ' Mono: the WCF client can post a call's completion to this thread's synchronization context,
+        ' which the waiting call blocks, so the call hung until its 1-minute timeout. The look-ups
+        ' run without the context (as in BraleVio, which installs none).
+        Dim ui_context As System.Threading.SynchronizationContext = System.Threading.SynchronizationContext.Current
+        System.Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
         Try
             m_Info.Initialize()
         Catch ex As Exception
@@ -44,6 +49,8 @@ Public Class FrmRegister
                               MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
             Me.BeginInvoke(New MethodInvoker(AddressOf Me.Close))
             Return
+        Finally
+            System.Threading.SynchronizationContext.SetSynchronizationContext(ui_context)
         End Try
 
         lblItemNo.Text = m_Info.ItemNo

@@ -32,7 +32,7 @@ Public Class StubService
         binding.ReaderQuotas.MaxArrayLength = 64 * 1024 * 1024
         binding.ReaderQuotas.MaxStringContentLength = 64 * 1024 * 1024
         Dim host As New ServiceHost(New StubService(storeFolder, masterFile))
-        host.AddServiceEndpoint(GetType(EdmsService), binding, address).Behaviors.Add(New ConnectionClose())
+        host.AddServiceEndpoint(GetType(EdmsService), binding, address)
         host.Open()
         Return host
     End Function
@@ -200,34 +200,4 @@ Public Class StubService
     Public Function FindEntryStateTbl(ByVal sAnkenCode As String) As EntryState Implements EdmsService.FindEntryStateTbl
         Return Nothing
     End Function
-End Class
-
-''' <summary>
-''' Answers every call with "Connection: close". Mono's HTTP listener drops a kept-alive connection
-''' after 15 s idle, and Mono's client then reused the dead connection: the next call failed or hung
-''' until its timeout. With this header the client opens a new connection for each call.
-''' </summary>
-Friend Class ConnectionClose
-    Implements System.ServiceModel.Description.IEndpointBehavior, System.ServiceModel.Dispatcher.IDispatchMessageInspector
-
-    Public Sub ApplyDispatchBehavior(ByVal endpoint As System.ServiceModel.Description.ServiceEndpoint, ByVal endpointDispatcher As System.ServiceModel.Dispatcher.EndpointDispatcher) Implements System.ServiceModel.Description.IEndpointBehavior.ApplyDispatchBehavior
-        endpointDispatcher.DispatchRuntime.MessageInspectors.Add(Me)
-    End Sub
-
-    Public Sub BeforeSendReply(ByRef reply As System.ServiceModel.Channels.Message, ByVal correlationState As Object) Implements System.ServiceModel.Dispatcher.IDispatchMessageInspector.BeforeSendReply
-        Dim prop As New System.ServiceModel.Channels.HttpResponseMessageProperty()
-        prop.Headers(System.Net.HttpResponseHeader.Connection) = "close"
-        reply.Properties(System.ServiceModel.Channels.HttpResponseMessageProperty.Name) = prop
-    End Sub
-
-    Public Function AfterReceiveRequest(ByRef request As System.ServiceModel.Channels.Message, ByVal channel As IClientChannel, ByVal instanceContext As InstanceContext) As Object Implements System.ServiceModel.Dispatcher.IDispatchMessageInspector.AfterReceiveRequest
-        Return Nothing
-    End Function
-
-    Public Sub AddBindingParameters(ByVal endpoint As System.ServiceModel.Description.ServiceEndpoint, ByVal bindingParameters As System.ServiceModel.Channels.BindingParameterCollection) Implements System.ServiceModel.Description.IEndpointBehavior.AddBindingParameters
-    End Sub
-    Public Sub ApplyClientBehavior(ByVal endpoint As System.ServiceModel.Description.ServiceEndpoint, ByVal clientRuntime As System.ServiceModel.Dispatcher.ClientRuntime) Implements System.ServiceModel.Description.IEndpointBehavior.ApplyClientBehavior
-    End Sub
-    Public Sub Validate(ByVal endpoint As System.ServiceModel.Description.ServiceEndpoint) Implements System.ServiceModel.Description.IEndpointBehavior.Validate
-    End Sub
 End Class
