@@ -9,6 +9,9 @@ Partial Class CtlSchedule
             If disposing AndAlso components IsNot Nothing Then
                 components.Dispose()
             End If
+            ' A disposed row no longer follows its schedule item and transfer.
+            m_Schedule = Nothing
+            m_Trans = Nothing
         Finally
             MyBase.Dispose(disposing)
         End Try

@@ -228,5 +228,6 @@ Public Class CtlSchedule
     Private Sub btnError_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnError.Click
         Dim dlg As New frmError(m_Schedule)
         dlg.ShowDialog()
+        dlg.Dispose()
     End Sub
 End Class

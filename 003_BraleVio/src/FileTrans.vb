@@ -78,8 +78,9 @@ Public Class FileTrans
         End If
 
         '個別のファイルを一つづつアップロード
+        Dim scs As ServiceReference1.EdmsServiceClient = Nothing
         Try
-            Dim scs As New ServiceReference1.EdmsServiceClient()
+            scs = New ServiceReference1.EdmsServiceClient()
             scs.StartUpload(Me.AGR_NO)
 
             For index As Integer = 0 To Files.Length - 1
@@ -93,8 +94,10 @@ Public Class FileTrans
                 Do
                     args.FileName = f
 
-                    '個別ファイルのアップロード
-                    UploadFile(f)
+                    '個別ファイルのアップロード（失敗は UploadFile が ErrorTransfer で知らせる）
+                    If Not UploadFile(f) Then
+                        Return False
+                    End If
 
                     '個別ファイルのアップロードが終わったらサイズチェックとハッシュチェックする
                     Dim FileSize As Long = (New FileInfo(f)).Length
@@ -134,11 +137,15 @@ Public Class FileTrans
 
             ' Reached only once every file has passed both checks.
             scs.EndUpload(scm.ScheduleList.FindItem(Me.AGR_NO).EntryData)
+            scs.Close()
         Catch ex As Exception
             ' The stack trace goes into the message so the error dialog can show it.
             args.Message = ex.Message & vbCr & vbCr & "〇エラー詳細" & vbCr & ex.StackTrace
             RaiseEvent ErrorTransfer(Me, args)
             Return False
+        Finally
+            ' A failed transfer leaves the client open; a closed one is left as it is.
+            If scs IsNot Nothing Then scs.Abort()
         End Try
         RaiseEvent EndTransfer(Me, args)
 
@@ -197,6 +204,7 @@ Public Class FileTrans
         '圧縮ファイルの存在確認
         If System.IO.File.Exists(sFile) = False Then
             ' Returns without raising any event.
+            scs.Abort()
             Return False
         End If
         Dim file As System.IO.FileInfo = New System.IO.FileInfo(sFile)
@@ -232,6 +240,7 @@ Public Class FileTrans
                         Else
                             args.Message = ex.Message & vbCr & vbCr & "〇エラー詳細" & vbCr & ex.StackTrace
                             RaiseEvent ErrorTransfer(Me, args)
+                            scs.Abort()
                             Return False
                         End If
                     End Try
@@ -243,6 +252,7 @@ Public Class FileTrans
                 My.Application.DoEvents()
             Loop Until ret = 0
         End Using
+        scs.Close()
         RaiseEvent EndUpload(Me, args)
         Return True
     End Function

@@ -26,10 +26,10 @@ Public Class frmError
         sb.Append("件　　名：").Append(m_Sc.WorkName).Append(vbCrLf).Append(vbCrLf)
 
         sb.Append("エラー内容：").Append(vbCrLf)
-        ' Upload's messages break lines with a bare vbCr, which a multiline TextBox does not show
-        ' as a break; the second Replace turns it into vbCrLf.
-        sb.Append(m_Sc.ErrorTitle.Replace(vbLf, vbCrLf).Replace(vbCr, vbCrLf)).Append(vbCrLf)
-        sb.Append(m_Sc.ErrorMsg.Replace(vbLf, vbCrLf).Replace(vbCr, vbCrLf))
+        ' Upload's messages break lines with a bare vbCr, and schedule.xml gives them back with
+        ' vbLf; a multiline TextBox shows only vbCrLf as a break, so every break becomes one vbCrLf.
+        sb.Append(m_Sc.ErrorTitle.Replace(vbCrLf, vbLf).Replace(vbCr, vbLf).Replace(vbLf, vbCrLf)).Append(vbCrLf)
+        sb.Append(m_Sc.ErrorMsg.Replace(vbCrLf, vbLf).Replace(vbCr, vbLf).Replace(vbLf, vbCrLf))
 
         TextBox1.Text = sb.ToString
 

@@ -19,8 +19,9 @@ Public Class frmSchedule
             Me.Close()
             Exit Sub
         End If
-        For Each ctl As CtlSchedule In pnlFrame.Controls
+        For Each ctl As CtlSchedule In pnlFrame.Controls.Cast(Of CtlSchedule).ToArray()
             RemoveHandler ctl.Delete, AddressOf Delete
+            ctl.Dispose()
         Next
         pnlFrame.Controls.Clear()
         pnlFrame.Controls.Clear()
