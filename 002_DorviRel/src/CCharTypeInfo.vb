@@ -286,6 +286,14 @@ Public Class CCharTypeInfo
             Return False
         End If
 
+        ' The Has* flags describe this scan only.
+        m_HasProhibitChar = False
+        m_HasOneByteChar = False
+        m_HasTwoByteChar = False
+        m_HasLowerChar = False
+        m_HasUpperChar = False
+        m_HasNumberChar = False
+
         Dim length As Integer = target_str.Length
         ' An empty string gives (0 To -1), which means empty arrays, and Scanner still returns
         ' True. Each array has one entry per UTF-16 char, so target_index lines up with

@@ -298,9 +298,9 @@ Public Class CCheckFolderManager
 
         Catch ex As Exception
 
-            ' The failure is only logged and loading continues. With no node, every attribute read
-            ' below gives an empty string, and no folders below the root are built.
+            ' A missing or unreadable selection file is logged and the load fails.
             CLog.WriteLine(CLog.Level.Warning, ex.Message)
+            Return False
         End Try
 
         'チェックフォルダー情報を作成する
@@ -396,22 +396,19 @@ Public Class CCheckFolderManager
             End If
 
             Dim dirinfo As New CCheckFolderInfo(target, title, is_ckeced, alt_xml_file, result_jp_year, visible)
-            ' The key is the immediate parent's target plus this target. For example, "ICON" and
+            ' The key is the parent's key (parent_target) plus this target. For example, "ICON" and
             ' "DRAWING" give "ICONDRAWING". A repeated key replaces the earlier entry.
             RegistTargetMap(parent_target & target, dirinfo)
 
             Dim parent_folder As CCheckFolderInfo = Nothing
 
-            ' This looks up the parent's bare target, not its combined key. It matches only a
-            ' parent registered under that bare key, such as a first-level folder whose target is
-            ' upper case.
-            If m_TargetTitleMap.TryGetValue(parent_target, parent_folder) Then
+            ' The parent is found by its key, upper-cased as RegistTargetMap stores it.
+            If m_TargetTitleMap.TryGetValue(UCase(parent_target), parent_folder) Then
                 parent_folder.AddChild(dirinfo)
                 dirinfo.Parent = parent_folder
             End If
-            ' Every child node is visited, not only dir_info elements. Non-element children read
-            ' as empty attributes and are still registered.
-            TraverseDirInfo(dir_info.ChildNodes, target_dir_path, result_jp_year, target)
+            ' Only the dir_info children are folders; comments and other nodes are skipped.
+            TraverseDirInfo(dir_info.SelectNodes("dir_info"), target_dir_path, result_jp_year, parent_target & target)
 
 
         Next

@@ -73,13 +73,12 @@ Public Class CCheckItemManager
                 Return False 'Dumpオープン失敗
             End If
 
-            ' Reads the field directly, not SelectedMap, so it throws unless Init or SelectedMap
-            ' has run first.
+            ' SelectedMap builds the map with every item selected if nothing has read it yet.
             For Each item_kind As Integer In System.Enum.GetValues(GetType(ItemKind))
 
                 writer.Write("enum_number=" & item_kind)
                 writer.Write(" enum_name=" & System.Enum.GetName(GetType(ItemKind), item_kind))
-                writer.WriteLine(" value=" & m_SelectedMap(CType(item_kind, ItemKind)))
+                writer.WriteLine(" value=" & SelectedMap(CType(item_kind, ItemKind)))
 
             Next
 

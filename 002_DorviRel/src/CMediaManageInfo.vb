@@ -432,6 +432,7 @@ Public Class CMediaManageInfo
         'テーブルからデータを取得する
         Dim strageTbl As EntryData
         strageTbl = serviceClient.FindEntryDataTbl(Me.ItemNo)
+        serviceClient.Close()
         ' When no saved entry data exists, the storage fields keep their current values, which are
         ' "" after construction.
         If Not strageTbl Is Nothing Then

@@ -98,8 +98,9 @@ Public Class CProhibitValidate
         If test_val.Length = 1 Then
             Return test_val(0) > 126
         Else
-            ' A multi-byte character passes only when it is absent from the loaded list.
-            Return (m_ProhibitCharsList.Contains(ch) = False)
+            ' A multi-byte character passes only when it is absent from the loaded list. Without a
+            ' list (its file could not be read) it is not judged and gives False.
+            Return (m_ProhibitCharsList IsNot Nothing AndAlso m_ProhibitCharsList.Contains(ch) = False)
         End If
 
     End Function

@@ -61,8 +61,8 @@ Public Class CSelectFieldManager
 			' share one entry.
 			Dim file_name As String = System.IO.Path.GetFileName(target_xml_path)
 
-			Dim xpath As String = String.Format("root_info/xml_info[@Name='{0}'][@Dtd='{1}']", file_name, dtd_apply_basis)
-			Dim file_node As System.Xml.XmlNode = m_TargetDom.SelectSingleNode(xpath)
+			' The entry is matched by comparing attribute values, so any file name can be looked up.
+			Dim file_node As System.Xml.XmlNode = m_TargetDom.SelectNodes("root_info/xml_info").Cast(Of System.Xml.XmlElement)().FirstOrDefault(Function(n) n.GetAttribute("Name") = file_name AndAlso n.GetAttribute("Dtd") = dtd_apply_basis)
 			If file_node Is Nothing Then
 				Return (False)
 			End If
@@ -114,8 +114,7 @@ Public Class CSelectFieldManager
 
 			Dim file_name As String = System.IO.Path.GetFileName(target_xml_path)
 
-			Dim xpath As String = String.Format("root_info/xml_info[@Name='{0}'][@Dtd='{1}']", file_name, dtd_apply_basis)
-			Dim file_node As System.Xml.XmlNode = m_TargetDom.SelectSingleNode(xpath)
+			Dim file_node As System.Xml.XmlNode = m_TargetDom.SelectNodes("root_info/xml_info").Cast(Of System.Xml.XmlElement)().FirstOrDefault(Function(n) n.GetAttribute("Name") = file_name AndAlso n.GetAttribute("Dtd") = dtd_apply_basis)
 			Dim root_node As System.Xml.XmlNode = m_TargetDom.SelectSingleNode("root_info")
 			' A settings file without root_info cannot be saved into, so it fails here.
 			If root_node Is Nothing Then

@@ -126,6 +126,24 @@ Public Class CheckFolderTests
         Assert.Equal("TEST", CCheckFolderManager.GetCheckFolderInfo("ST001").Target)
     End Sub
 
+    <Fact>
+    Public Sub Init_SkipsCommentsInTheFolderList()
+        Dim list_file As String = Path.Combine(CFiles.GetFilesDir(), "SELECT_CHECK_FOLDER.XML")
+        Dim saved As String = File.ReadAllText(list_file)
+        Dim photo As String = "<dir_info target=""PHOTO"" title=""写真"" visible=""TRUE"">"
+        File.WriteAllText(list_file, saved.Replace(photo, photo & "<!-- 写真の下位フォルダ -->"))
+        Try
+            CEnv.FinalSourceFolderPath = DeliveryDir
+            CDeliveryInfo.IndexXmlPath = Path.Combine(DeliveryDir, "INDEX_D.XML")
+            Assert.True(CCheckFolderManager.Init())
+            Dim photo_info As CCheckFolderInfo = CCheckFolderManager.GetCheckFolderInfo("PHOTO")
+            Assert.Equal("PHOTO", photo_info.Target)
+            Assert.Same(photo_info, CCheckFolderManager.GetCheckFolderInfo("PHOTOPIC").Parent)
+        Finally
+            File.WriteAllText(list_file, saved)
+        End Try
+    End Sub
+
 End Class
 
 Public Class UtilityTests
@@ -194,6 +212,18 @@ Public Class UtilityTests
         Assert.False(validator.isAllowedChar("ア"c))
         Assert.True(validator.isAllowedChar("①"c))
         Assert.True(validator.isAllowedChar("ｱ"c))
+    End Sub
+
+    <Fact>
+    Public Sub ProhibitedChars_WithoutTheTableDoNotThrow()
+        Dim table As String = Path.Combine(CFiles.GetFilesDir(), "valid-2byte-chars.txt")
+        File.Move(table, table & ".bak")
+        Try
+            Dim validator As CProhibitValidate = CType(Activator.CreateInstance(GetType(CProhibitValidate), True), CProhibitValidate)
+            Assert.False(validator.isAllowedChar("漢"c))
+        Finally
+            File.Move(table & ".bak", table)
+        End Try
     End Sub
 
 End Class
