@@ -95,19 +95,20 @@ Public Class CAesManaged
         If False = IsNothing(encrypted) Then
             Try
                 ' Create file to write to. 
-                Dim fs As New System.IO.FileStream(sourceDirectory + "\certificate", FileMode.Create, FileAccess.Write)
+                Using fs As New System.IO.FileStream(sourceDirectory + "\certificate", FileMode.Create, FileAccess.Write)
 
-                ' 初期ベクターを１６バイト書き込む
-                fs.Write(Me.m_BytesIV, 0, Me.m_BytesIV.Length)
+                    ' 初期ベクターを１６バイト書き込む
+                    fs.Write(Me.m_BytesIV, 0, Me.m_BytesIV.Length)
 
-                ' 暗号化したバイナリデータを書き込む、
-                fs.Write(encrypted, 0, encrypted.Length)
+                    ' 暗号化したバイナリデータを書き込む、
+                    fs.Write(encrypted, 0, encrypted.Length)
 
-                ' 終わったらバッファをクローズします
-                fs.Close()
+                    ' 終わったらバッファをクローズします
+                End Using
             Catch ex As Exception
                 CLog.WriteLine(CLog.Level.ERR_CRITICAL, ex.Message)
-
+                ' 保存失敗
+                Return False
             End Try
         End If
 
@@ -119,21 +120,22 @@ Public Class CAesManaged
 
         If False = IsNothing(encrypted) Then
             Try
-                Dim zipFile As ICSharpCode.SharpZipLib.Zip.ZipFile = New ICSharpCode.SharpZipLib.Zip.ZipFile(dest_file_name)
-                If Not zipFile Is Nothing Then
-                    zipFile.BeginUpdate()
+                Using zipFile As ICSharpCode.SharpZipLib.Zip.ZipFile = New ICSharpCode.SharpZipLib.Zip.ZipFile(dest_file_name)
+                    If Not zipFile Is Nothing Then
+                        zipFile.BeginUpdate()
 
-                    ' バイナリを文字列(base64)に変換し、zipコメント部に格納する
-                    Dim strBase64 As String = System.Convert.ToBase64String(CombineByteArrays(Me.m_BytesIV, encrypted))
-                    zipFile.SetComment(strBase64)
+                        ' バイナリを文字列(base64)に変換し、zipコメント部に格納する
+                        Dim strBase64 As String = System.Convert.ToBase64String(CombineByteArrays(Me.m_BytesIV, encrypted))
+                        zipFile.SetComment(strBase64)
 
-                    zipFile.CommitUpdate()
-                    zipFile.Close()
-                End If
+                        zipFile.CommitUpdate()
+                    End If
+                End Using
 
             Catch ex As Exception
                 CLog.WriteLine(CLog.Level.ERR_CRITICAL, ex.Message)
-
+                ' 保存失敗
+                Return False
             End Try
         End If
 

@@ -207,10 +207,12 @@ Public Class CCheckFuncInfo
                                 If Integer.TryParse(spec_values(1), range_level) Then
                                     CLog.WriteLine(CLog.Level.DEBUG, "arg_tag:" + arg_tag + " range_level:" & range_level)
                                     found_node_list = target_node_manager.NeighborhoodNodes(node_index, arg_tag, range_level)
-                                    For Each target_node As CTargetNode In found_node_list
-                                        ' 参照リストに追加
-                                        m_RefTagNodeList.Item(arg_tag).Add(target_node)
-                                    Next
+                                    If Not found_node_list Is Nothing Then
+                                        For Each target_node As CTargetNode In found_node_list
+                                            ' 参照リストに追加
+                                            m_RefTagNodeList.Item(arg_tag).Add(target_node)
+                                        Next
+                                    End If
                                 End If
                             End If
                         Else

@@ -297,6 +297,7 @@ Public Class CDirInfo
                 child.ExpandByXsl()
             ElseIf CType(child, CFileInfo).IsXsl Then
                 Dim tmpfile As String = ""
+                Dim xml_reader As System.Xml.XmlReader = Nothing
                 Try
                     Dim writer_settings As New System.Xml.XmlWriterSettings
                     writer_settings.Encoding = System.Text.Encoding.GetEncoding("Shift_JIS")
@@ -310,13 +311,13 @@ Public Class CDirInfo
                     Dim xml_file_info As CFileInfo = GetAncestorXmlFileInfo(True)
                     ' If no index file is found above, xml_file_info is Nothing. The dereference
                     ' then throws, the Catch logs it, and the XSL entry stays.
-                    Dim xml_reader As System.Xml.XmlReader = CUtility.XmlDtdReaderCreateSafe(xml_file_info.FullName)
+                    xml_reader = CUtility.XmlDtdReaderCreateSafe(xml_file_info.FullName)
                     Dim multi_year_record As CMultiDtdRecord = CMultiYearManager.GetMultiDtdRecordByXml(xml_file_info.FullName)
-                    ' This Return ends the whole method. Later children are not visited, and
-                    ' expansions already collected are not inserted.
+                    ' Without a year record this XSL entry stays as it is; the later children are
+                    ' still expanded.
                     If multi_year_record Is Nothing Then
                         CLog.WriteLine(CLog.Level.ERROR, "multi_year_recordがNothing。xml_file_info.FullName=" & xml_file_info.FullName)
-                        Return True
+                        Exit Try
                     End If
                     Dim xsl_transform As New System.Xml.Xsl.XslCompiledTransform()
                     Dim xsltSettings As New System.Xml.Xsl.XsltSettings()
@@ -356,12 +357,13 @@ Public Class CDirInfo
                         index_stack.Push(c_index)
                     End If
                     xsl_transform = Nothing
-                    xml_reader = Nothing
                     writer.Close()
                     memory_stream.Close()
                 Catch ex As Exception
                     CLog.WriteLine(CLog.Level.ERROR, ex.Message)
                 Finally
+                    ' The index file is closed whether or not the transform succeeded.
+                    If xml_reader IsNot Nothing Then xml_reader.Close()
                     If tmpfile <> "" AndAlso System.IO.File.Exists(tmpfile) Then
                         System.IO.File.Delete(tmpfile)
                     End If

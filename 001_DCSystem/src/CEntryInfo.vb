@@ -509,8 +509,11 @@ Public MustInherit Class CEntryInfo
         If sw Is Nothing Then
             Return False
         End If
-        Dump(sw, 0)
-        sw.Close()
+        Try
+            Dump(sw, 0)
+        Finally
+            sw.Close()
+        End Try
         Return True
     End Function
 

@@ -82,10 +82,13 @@ Public Class CEntryManager
         End Try
 
         m_EntryTreeBuilder = New CEntryTreeBuilder
-        ' A failed build is only logged; the method still returns True.
+        ' A failed build is logged and reported as False.
         If m_EntryTreeBuilder.Build(index_reader) = False Then
             CLog.WriteLine(CLog.Level.ERROR, "定義ファイルからのツリー構築に失敗しました")
+            index_reader.Close()
+            Return False
         End If
+        index_reader.Close()
 
         CLog.WriteLine(CLog.Level.INFO, "finish")
         Return True

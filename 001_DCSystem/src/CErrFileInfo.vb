@@ -41,6 +41,7 @@ Public Class CErrFileInfo
     End Property
     Public Function AddMessage(ByVal err_node_msg As CErrNodeMsg) As Boolean
         Me.m_ErrNodeMsgList.Add(err_node_msg)
+        Return True
     End Function
     ''' <summary>
     ''' エラーメッセージ数

@@ -51,7 +51,13 @@ Public Class CFileInfo
     ''' </summary>
     ''' <returns></returns>
     Public Function DeepCopy() As CFileInfo
-        Return Me.ShallowCopy()
+        ' As in CDirInfo, the copy gets its own list of cloned children.
+        Dim cloneObj As CFileInfo = Me.ShallowCopy()
+        cloneObj.Children = New List(Of CEntryInfo)
+        For Each child As CEntryInfo In Me.Children
+            cloneObj.Children.Add(child.Clone)
+        Next
+        Return cloneObj
     End Function
     ''' <summary>
     ''' パス名を設定する
@@ -187,7 +193,6 @@ Public Class CFileInfo
         For Each entry_info As CEntryInfo In Me.Children
             entry_info.SetVirtualMark()
         Next
-        Me.IsVirtual = True
         Return True
     End Function
     ''' <summary>

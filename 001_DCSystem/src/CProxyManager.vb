@@ -137,6 +137,10 @@ Public Class CProxyManager
     ''' <returns>分離成功有無</returns>
     Private Shared Function ParseProxyUrl(ByVal target_value As String, ByRef proxy_url As String, ByRef proxy_port As String) As Boolean
         Try
+            '「http://host:port/」の形式では、スキームと末尾の「/」を除く
+            If target_value.Contains("://") Then target_value = target_value.Substring(target_value.IndexOf("://") + 3)
+            target_value = target_value.TrimEnd("/"c)
+
             'ポート指定の位置を見つける
             Dim pos As Integer = target_value.LastIndexOf(":"c)
             If pos < 0 Then
@@ -203,7 +207,8 @@ Public Class CProxyManager
             Dim proxy As IWebProxy = WebRequest.DefaultWebProxy
             proxy.Credentials = CredentialCache.DefaultCredentials
 
-            If proxy Is Nothing Then
+            ' A proxy that bypasses the target (none is set) returns the target itself from GetProxy.
+            If proxy Is Nothing OrElse proxy.IsBypassed(New Uri("http://www.example.com")) Then
                 CLog.WriteLine(CLog.Level.ERR_CRITICAL, "デフォルトブラウザのプロキシ情報は設定されていません。")
                 Return False
             Else

@@ -218,7 +218,9 @@ Public Class CRuleManager
         If multi_year_record Is Nothing = True Then
             CLog.WriteLine(CLog.Level.ERR, "multi_year_record Is Nothing. target_xml_filepath=" + target_xml_filepath)
             Dim no_year_manager As New CTargetNodeManager
-            no_year_manager.TraverseXml(CUtility.XmlDtdReaderCreateSafe(target_xml_filepath), err_file_info)
+            Dim no_year_reader As XmlReader = CUtility.XmlDtdReaderCreateSafe(target_xml_filepath)
+            no_year_manager.TraverseXml(no_year_reader, err_file_info)
+            no_year_reader.Close()
             Dim check_node As CTargetNode = no_year_manager.CheckNode("適用要領基準")
             If Not check_node Is Nothing Then
                 ' DOLFILES.XMLに「適用要領基準」という項目あり。
@@ -263,6 +265,7 @@ Public Class CRuleManager
             result = .TraverseXml(target_xml_dtd_reader, err_file_info)
             If result <> True Then
                 CLog.WriteLine(CLog.Level.ERR, "XMLファイル解析エラー発生 target_xml_filepath=" + target_xml_filepath)
+                target_xml_dtd_reader.Close()
                 Return False
             End If
 

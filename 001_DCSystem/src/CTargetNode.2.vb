@@ -501,10 +501,10 @@ Partial Public Class CTargetNode
 
                 'ファイル名部分を取得
                 Dim file_name = Path.GetFileName(file_path)
-                ' The two files are skipped for every year value not starting with H16, not only
-                ' earlier ones. When JpYear is empty they are always checked.
+                ' The two files are skipped for years before H16 (and for a year that cannot be
+                ' read). When JpYear is empty they are always checked.
                 If Not String.IsNullOrEmpty(JpYear) Then
-                    If Not UCase(JpYear).StartsWith("H16") Then
+                    If CUtility.JpYearToValue(JpYear) < CUtility.JpYearToValue("H16_01") Then
                         Select Case UCase(file_name)
                             Case "SURV_DOC.XML"
                                 Continue For
@@ -610,7 +610,7 @@ Partial Public Class CTargetNode
                     version = space_url_node_list(0).Value
                 End If
                 ' Only the first space-URL node supplies the version. Any other version, including
-                ' an empty one, reports 322 against that node.
+                ' an empty one, reports 322 against that node (this node when there is none).
                 Select Case version
                     Case "2.0"
                         If UCase(file_ext) <> ".TIF" Then
@@ -632,7 +632,7 @@ Partial Public Class CTargetNode
                             err_file_info.AddMessage(error_msg)
                         End If
                     Case Else
-                        Dim error_msg = New CErrNodeMsg(String.Format(CExternalMessage.Msg(322), version), {space_url_node_list(0)})
+                        Dim error_msg = New CErrNodeMsg(String.Format(CExternalMessage.Msg(322), version), {FirstNodeOrMe(space_url_node_list)})
                         err_file_info.AddMessage(error_msg)
                 End Select
             End If

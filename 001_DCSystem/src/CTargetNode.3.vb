@@ -87,7 +87,7 @@ Partial Public Class CTargetNode
       Case "LC", "PL", "GV"
         If LC_z_X_KOUSITENObj.Count = 0 OrElse String.IsNullOrEmpty(LC_z_X_KOUSITENObj(0).Value) Then
           err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.ERR_SEKKEITEN_FORMAT_INVALID_1), msg_zumen_name), _
-                                                    New CTargetNode() {LC_z_X_KOUSITENObj(0)}))
+                                                    New CTargetNode() {FirstNodeOrMe(LC_z_X_KOUSITENObj)}))
         Else
           ' Only grid-point values "00" and "01" require reference-point data. Any other non-empty
           ' value passes without further checks.
@@ -102,33 +102,33 @@ Partial Public Class CTargetNode
                   '緯度経度が指定されたとき
                   If Not is_entry1 Then
                     err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.ERR_SEKKEITEN_FORMAT_INVALID_2), "基準点情報緯度"), _
-                                                    New CTargetNode() {LC_ido1Obj(0)}))
+                                                    New CTargetNode() {FirstNodeOrMe(LC_ido1Obj)}))
                   End If
                   If Not is_entry2 Then
                     err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.ERR_SEKKEITEN_FORMAT_INVALID_2), "基準点情報経度"), _
-                                                    New CTargetNode() {LC_keido1Obj(0)}))
+                                                    New CTargetNode() {FirstNodeOrMe(LC_keido1Obj)}))
                   End If
                 Else
                   '緯度経度が指定されていない場合
                   If Not (is_entry3 And is_entry4 And is_entry5) Then
                     If Not is_entry3 Then
                       err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.ERR_SEKKEITEN_FORMAT_INVALID_2), "基準点情報平面直角座標系番号"), _
-                                                    New CTargetNode() {LC_zahyou_keiObj(0)}))
+                                                    New CTargetNode() {FirstNodeOrMe(LC_zahyou_keiObj)}))
                     End If
                     If Not is_entry4 Then
                       err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.ERR_SEKKEITEN_FORMAT_INVALID_2), "基準点情報平面直角座標X座標"), _
-                                                    New CTargetNode() {LC_zahyou_xObj(0)}))
+                                                    New CTargetNode() {FirstNodeOrMe(LC_zahyou_xObj)}))
                     End If
                     If Not is_entry5 Then
                       err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.ERR_SEKKEITEN_FORMAT_INVALID_2), "基準点情報平面直角座標Y座標"), _
-                                                    New CTargetNode() {LC_zahyou_yObj(0)}))
+                                                    New CTargetNode() {FirstNodeOrMe(LC_zahyou_yObj)}))
                     End If
                   End If
                 End If
               Else
                 ' When none of the five items is entered, a single message cites all five nodes.
                 err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.ERR_SEKKEITEN_FORMAT_INVALID_3), msg_zumen_name), _
-                                                    New CTargetNode() {LC_ido1Obj(0), LC_keido1Obj(0), LC_zahyou_keiObj(0), LC_zahyou_xObj(0), LC_zahyou_yObj(0)}))
+                                                    New CTargetNode() {FirstNodeOrMe(LC_ido1Obj), FirstNodeOrMe(LC_keido1Obj), FirstNodeOrMe(LC_zahyou_keiObj), FirstNodeOrMe(LC_zahyou_xObj), FirstNodeOrMe(LC_zahyou_yObj)}))
               End If
           End Select
         End If

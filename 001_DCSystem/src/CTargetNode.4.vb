@@ -157,9 +157,9 @@ Partial Public Class CTargetNode
                     End If
                 End If
 
-                ' The first eight characters are the duplicate key, so names that differ only
-                ' after the eighth character count as the same file.
-                base_name = elem_ary(3).Substring(0, 8)
+                ' The first eight characters (the whole name if shorter) are the duplicate key, so
+                ' names that differ only after the eighth character count as the same file.
+                base_name = elem_ary(3).Substring(0, Math.Min(8, elem_ary(3).Length))
 
                 'ベースネームをキー
                 ifir_tag_dict.Item(base_name).Add(target_node)
@@ -246,16 +246,16 @@ Partial Public Class CTargetNode
         '日本測地系2011に"日本測地系2000"及び"日本測地系2000（国家座標、西暦年月日）”を含む場合
         If header_exit Then
             If Not exit_list(1) Then
-                err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), sokuryo_xml_tags(1)(0)))
+                err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), FirstNodeOrMe(sokuryo_xml_tags(1))))
             End If
             If Not exit_list(2) Then
-                err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), sokuryo_xml_tags(2)(0)))
+                err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), FirstNodeOrMe(sokuryo_xml_tags(2))))
             End If
             If Not exit_list(3) Then
-                err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), sokuryo_xml_tags(3)(0)))
+                err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), FirstNodeOrMe(sokuryo_xml_tags(3))))
             End If
             If Not exit_list(4) Then
-                err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), sokuryo_xml_tags(4)(0)))
+                err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), FirstNodeOrMe(sokuryo_xml_tags(4))))
             End If
 
             Return True
@@ -265,19 +265,19 @@ Partial Public Class CTargetNode
         '日本測地系2011に"日本測地系2000"及び"日本測地系2000（国家座標、西暦年月日）”を含まない場合
         If none_header_exit Then
             If Not exit_list(5) Then
-                err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), sokuryo_xml_tags(5)(0)))
+                err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), FirstNodeOrMe(sokuryo_xml_tags(5))))
             End If
             If Not exit_list(6) Then
-                err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), sokuryo_xml_tags(6)(0)))
+                err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), FirstNodeOrMe(sokuryo_xml_tags(6))))
             End If
             If Not exit_list(7) Then
-                err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), sokuryo_xml_tags(7)(0)))
+                err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), FirstNodeOrMe(sokuryo_xml_tags(7))))
             End If
             If Not exit_list(8) Then
-                err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), sokuryo_xml_tags(8)(0)))
+                err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), FirstNodeOrMe(sokuryo_xml_tags(8))))
             End If
             If Not exit_list(9) Then
-                err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), sokuryo_xml_tags(9)(0)))
+                err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), FirstNodeOrMe(sokuryo_xml_tags(9))))
             End If
         End If
 
@@ -478,8 +478,8 @@ Partial Public Class CTargetNode
             Const CADFILE_ERR_CODE2 As CExternalMessage.MCode = CExternalMessage.MCode.MCode307
 
             ' Files dated before 201703 follow the older rule: the name is exactly 8 characters.
-            ' From 201703 on, the name may be 8 to 60 characters.
-            If CInt(date_str) < 201703 Then
+            ' From 201703 on, and when no date is given, the name may be 8 to 60 characters.
+            If date_str <> "" AndAlso CInt(date_str) < 201703 Then
                 If file_name.Length <> 8 Then
                     'ファイル名の長さが制限範囲内にありません。
                     err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CADFILE_ERR_CODE1), Me))
@@ -510,7 +510,7 @@ Partial Public Class CTargetNode
             If CCheckItemManager.SelectedMap(CCheckItemManager.ItemKind.FILE_NAME) Then
                 Const FILE_NAME_ERR_CODE As CExternalMessage.MCode = CExternalMessage.MCode.MCode309
 
-                If CInt(date_str) < 201703 Then
+                If date_str <> "" AndAlso CInt(date_str) < 201703 Then
                     'ファイル名の検証(1桁目専用）
                     If CUtility.IsMatch(file_name.Substring(0, 1), "^[SCDM]$") = False Then
                         err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode308), Me))

@@ -723,8 +723,8 @@ Partial Public Class CTargetNode
                     Continue For
                 End If
 
-                ' 先頭5文字をキーとしてグルーピングする
-                Dim key As String = target_node.Value.Substring(0, 5)
+                ' 先頭5文字をキーとしてグルーピングする（5文字未満は全体）
+                Dim key As String = target_node.Value.Substring(0, Math.Min(5, target_node.Value.Length))
                 group_map_A.Item(key).Add(target_node)
             End If
 

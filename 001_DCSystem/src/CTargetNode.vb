@@ -437,13 +437,25 @@ Partial Public Class CTargetNode
         If Parent IsNot Nothing Then
             item_cp.Parent = DirectCast(Parent.Clone(), CTargetNode)
         End If
+        ' Clone shares the lists, so the copy gets new lists of the same children.
         If Children IsNot Nothing Then
-            item_cp.Children.AddRange(Children)
+            item_cp.Children = New List(Of CTargetNode)(Children)
         End If
         If AttrChildren IsNot Nothing Then
-            item_cp.AttrChildren.AddRange(AttrChildren)
+            item_cp.m_AttrChildren = New List(Of CTargetNode)(AttrChildren)
         End If
         Return item_cp
+    End Function
+
+    ''' <summary>
+    ''' The first node of a reference list, or this node when the list is empty, so that a message
+    ''' on a missing item is shown on the node being checked.
+    ''' </summary>
+    Private Function FirstNodeOrMe(node_list As List(Of CTargetNode)) As CTargetNode
+        If node_list.Count > 0 Then
+            Return node_list(0)
+        End If
+        Return Me
     End Function
 
     Public Function Clone() As Object Implements System.ICloneable.Clone

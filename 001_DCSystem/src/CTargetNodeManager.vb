@@ -507,7 +507,9 @@ Public Class CTargetNodeManager
     ' -------------------------------------------------------------------------------
     Public Function DownDepthNodes(target_index As Integer, search_tag_name As String, current_check_tag_name As String) As List(Of CTargetNode)
         CLog.WriteLine(CLog.Level.Info, "start")
-        If target_index < 0 OrElse target_index > m_TargetNodeList.Count Then
+        ' Attributes take indices too, so an element index may exceed the element count; an
+        ' unknown index is caught by the map below.
+        If target_index < 0 Then
             Return Nothing
         End If
 

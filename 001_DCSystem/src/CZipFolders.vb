@@ -208,9 +208,8 @@ Public Class CZipFolders
             zipEvents.CompletedFile = New CompletedFileHandler(AddressOf Me.CompletedFile)
             Dim zipper As New ICSharpCode.SharpZipLib.Zip.FastZip(zipEvents)
             If Path.GetFileNameWithoutExtension(zipFileName) = "ROOT" Then
-                ' Unanchored pattern: any file name with at least one character before "xml" or
-                ' "dtd" passes, not only those extensions.
-                Dim regularExpStr As String = ".+xml|.+dtd"
+                ' Only the .xml and .dtd extensions pass (FastZip's name filter ignores case).
+                Dim regularExpStr As String = "\.xml$|\.dtd$"
                 zipper.CreateZip(zipFileName, sourceDirectory, recurse, regularExpStr, Nothing)
             Else
                 Dim tmp As String = Trim(sourceDirectory)

@@ -74,14 +74,14 @@ Public Class CheckExistFolderAndFiles
             If Not ExistsMatchedFile(basePath, "^[pP][rR][iI][cC][oO][nN].([xX][lL][sS]|[xX][lL][sS][xX])$") Then
                 err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.SPEC_E_00007_Message), relativePathForDisplay, "PRICON.XLS（XLSX）"), {tnode}))
             End If
-            ' The serial suffix is two digits with a non-zero second digit: "BIMCIMPLA00_01.PDF"
-            ' matches and "BIMCIMPLA00_00.PDF" does not.
-            If Not ExistsMatchedFile(basePath, "^[bB][iI][mM][cC][iI][mM][pP][lL][aA]00_[0-9][1-9].[pP][dD][fF]$") Then
+            ' The serial suffix is two digits from 01 to 99: "BIMCIMPLA00_01.PDF" and
+            ' "BIMCIMPLA00_10.PDF" match and "BIMCIMPLA00_00.PDF" does not.
+            If Not ExistsMatchedFile(basePath, "^[bB][iI][mM][cC][iI][mM][pP][lL][aA]00_(0[1-9]|[1-9][0-9]).[pP][dD][fF]$") Then
                 err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.SPEC_E_00008_Message), relativePathForDisplay, "BIMCIM実施計画書（PDF）"), {tnode}))
             End If
             ' The report may be PDF, DOC or DOCX. PDF appears in the message only as the display
             ' name.
-            If Not ExistsMatchedFile(basePath, "^[bB][iI][mM][cC][iI][mM][rR][eE][pP]_[0-9][1-9].([pP][dD][fF]|[dD][oO][cC]|[dD][oO][cC][xX])$") Then
+            If Not ExistsMatchedFile(basePath, "^[bB][iI][mM][cC][iI][mM][rR][eE][pP]_(0[1-9]|[1-9][0-9]).([pP][dD][fF]|[dD][oO][cC]|[dD][oO][cC][xX])$") Then
                 err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.SPEC_E_00008_Message), relativePathForDisplay, "BIMCIM実施報告書（PDF）"), {tnode}))
             End If
 
@@ -143,10 +143,10 @@ Public Class CheckExistFolderAndFiles
             If Not ExistsMatchedFile(basePath, "^[pP][rR][iI][cC][oO][nN].([xX][lL][sS]|[xX][lL][sS][xX])$") Then
                 err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.SPEC_E_00007_Message), relativePathForDisplay, "PRICON.XLS（XLSX）"), {tnode}))
             End If
-            If Not ExistsMatchedFile(basePath, "^[bB][iI][mM][cC][iI][mM][pP][lL][aA]00_[0-9][1-9].[pP][dD][fF]$") Then
+            If Not ExistsMatchedFile(basePath, "^[bB][iI][mM][cC][iI][mM][pP][lL][aA]00_(0[1-9]|[1-9][0-9]).[pP][dD][fF]$") Then
                 err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.SPEC_E_00008_Message), relativePathForDisplay, "BIMCIM実施計画書（PDF）"), {tnode}))
             End If
-            If Not ExistsMatchedFile(basePath, "^[bB][iI][mM][cC][iI][mM][rR][eE][pP]_[0-9][1-9].([pP][dD][fF]|[dD][oO][cC]|[dD][oO][cC][xX])$") Then
+            If Not ExistsMatchedFile(basePath, "^[bB][iI][mM][cC][iI][mM][rR][eE][pP]_(0[1-9]|[1-9][0-9]).([pP][dD][fF]|[dD][oO][cC]|[dD][oO][cC][xX])$") Then
                 err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.SPEC_E_00008_Message), relativePathForDisplay, "BIMCIM実施報告書（PDF）"), {tnode}))
             End If
 
@@ -463,10 +463,10 @@ Public Class CheckExistFolderAndFiles
                 err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.SPEC_E_00007_Message), relativePathForDisplay, "PRICON.XLS（XLSX）"), {tnode}))
             End If
             ' Example: "CIMPLA00_01.PDF" matches and "CIMPLA00_00.PDF" does not.
-            If Not ExistsMatchedFile(basePath, "^[cC][iI][mM][pP][lL][aA]00_[0-9][1-9].[pP][dD][fF]$") Then
+            If Not ExistsMatchedFile(basePath, "^[cC][iI][mM][pP][lL][aA]00_(0[1-9]|[1-9][0-9]).[pP][dD][fF]$") Then
                 err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.SPEC_E_00008_Message), relativePathForDisplay, "CIM実施計画書（PDF）"), {tnode}))
             End If
-            If Not ExistsMatchedFile(basePath, "^[cC][iI][mM][rR][eE][pP]_[0-9][1-9].([pP][dD][fF]|[dD][oO][cC]|[dD][oO][cC][xX])$") Then
+            If Not ExistsMatchedFile(basePath, "^[cC][iI][mM][rR][eE][pP]_(0[1-9]|[1-9][0-9]).([pP][dD][fF]|[dD][oO][cC]|[dD][oO][cC][xX])$") Then
                 err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.SPEC_E_00008_Message), relativePathForDisplay, "CIM実施報告書（PDF）"), {tnode}))
             End If
 

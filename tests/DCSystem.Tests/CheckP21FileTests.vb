@@ -51,6 +51,14 @@ Public Class CheckP21FileTests
             err_file_info = New CErrFileInfo
             manager.CheckNode("NAME").SpecialCheck(Nothing, "CheckCadFilename(NAME,MANUAL_NAME,ORIGIN_DIV,PROGRESS_DIV,PROJECT/SUBMISSION_DATE,PROJECT/KIND_DATE)", err_file_info)
             Assert.Equal(1, err_file_info.ErrNodeMsgList.Count)
+
+            ' A kind without its year and month still runs the name and drawing checks (the newer rule).
+            File.WriteAllText(xml_path, File.ReadAllText(xml_path).Replace("土木202204", "土木"))
+            manager = New CTargetNodeManager With {.TargetXmlFilename = xml_path}
+            Assert.True(manager.TraverseXml(CUtility.XmlDtdReaderCreateSafe(xml_path), err_file_info))
+            err_file_info = New CErrFileInfo
+            manager.CheckNode("NAME").SpecialCheck(Nothing, "CheckCadFilename(NAME,MANUAL_NAME,ORIGIN_DIV,PROGRESS_DIV,PROJECT/SUBMISSION_DATE,PROJECT/KIND_DATE)", err_file_info)
+            Assert.Equal({String.Format(CExternalMessage.Msg(326), "001D0PLZ", "D-XYZ")}, err_file_info.ErrNodeMsgList.Select(Function(m) m.Message).ToArray())
         Finally
             CCheckItemManager.Init()
             Directory.Delete(dir, True)

@@ -28,6 +28,7 @@ Public Class FamilyCheckTests
     <InlineData("PHOTO/PHOTO.XML", "PHOTO", "<写真区分>施工状況写真</写真区分>", "<写真区分>出来形管理写真</写真区分>", "種別", "EM0357")>
     <InlineData("DRAWING/DRAWING.XML", "DRAWING", "<ラスタファイル数>1</ラスタファイル数>", "<ラスタファイル数>2</ラスタファイル数>", "ラスタファイル数", "EM0343")>
     <InlineData("DRAWING/DRAWING.XML", "DRAWING", "<ラスタファイル名>001D0PL1.TIF</ラスタファイル名>", "<ラスタファイル名>001D0PL0.TIF</ラスタファイル名>", "ラスタファイル名", "325")>
+    <InlineData("DRAWING/DRAWING.XML", "DRAWING", "<SXFバージョン>3.1</SXFバージョン>", "", "ラスタファイル名", "322")>
     <InlineData("DRAWING/DRAWING.XML", "DRAWING", "<SAFファイル名>001D0PLZ.SAF</SAFファイル名>", "<SAFファイル名>001D0PLY.SAF</SAFファイル名>", "SAFファイル名", "318")>
     <InlineData("DRAWING/DRAWING.XML", "DRAWING", "<新規レイヤ名>D-STR-AB1</新規レイヤ名>", "<新規レイヤ名>X-STR</新規レイヤ名>", "新規レイヤ名", "346")>
     <InlineData("DRAWING/DRAWING.XML", "DRAWING", "<対象工種ID>1</対象工種ID>", "<対象工種ID>99</対象工種ID>", "対象工種ID", "No301")>

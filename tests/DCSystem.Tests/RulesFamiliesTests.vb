@@ -45,6 +45,19 @@ Public Class RulesFamiliesTests
     End Sub
 
     <Fact>
+    Public Sub BasicPointWithoutLatitudeAndLongitudeIsReported()
+        Using d As New SampleDelivery
+            ' The map kind is read from characters 3 and 4 of the name (PL, a plan).
+            d.Edit("DRAWING/DRAWING.XML", "<図面ファイル名>001D0PLZ.P21", "<図面ファイル名>D0PL001Z.P21")
+            d.Edit("DRAWING/DRAWING.XML", "<基準点緯度>0354010</基準点緯度>", "")
+            d.Edit("DRAWING/DRAWING.XML", "<基準点経度>1394010</基準点経度>", "")
+            d.Open()
+            Dim errs = d.Check("DRAWING/DRAWING.XML", "DRAWING")
+            Assert.True(SampleDelivery.Has(errs, "基準点情報,平面直角座標系番号,平面直角座標X,平面直角座標Y", "ERR_SEKKEITEN_FORMAT_INVALID_3"), SampleDelivery.Lines(errs))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub FilledRegistrationNumberIsAccepted()
         Using d As New SampleDelivery
             d.Edit("INDEX_D.XML", "<業務実績システム登録番号></業務実績システム登録番号>", "<業務実績システム登録番号>1234567890</業務実績システム登録番号>")

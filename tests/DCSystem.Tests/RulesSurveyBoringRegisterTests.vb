@@ -49,6 +49,7 @@ Public Class RulesSurveyBoringRegisterTests
             d.Edit("SURVEY/SURVEY.XML", "KITCD002.SIM", "KITAB0X1.SIM")
             d.Edit("SURVEY/SURVEY.XML", "KTN01001.PDF", "KTN09001.PDF")
             File.WriteAllText(d.PathOf("SURVEY/README.TXT"), "x")
+            File.WriteAllText(d.PathOf("SURVEY/SURV_DOC.XML"), "x")
             File.WriteAllText(d.PathOf("SURVEY/KITEN/DATA/KIT-1.SIM"), "x")
             d.Open()
             Dim errs = CheckAll(d, "SURVEY/SURVEY.XML", "SURVEY")
@@ -63,6 +64,19 @@ Public Class RulesSurveyBoringRegisterTests
                             "成果物ファイルパス", "MCode398",
                             "", "FILE_NAME_INVALID_NOARG",
                             "", "FILE_NAME_INVALID")
+            ' SURV_DOC.XML is exempt only before H16.
+            Assert.Contains(errs.SelectMany(Function(f) f.ErrNodeMsgList), Function(m) If(m.Contents, "").EndsWith("SURV_DOC.XML"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SurveyCertificationWithShortNamesFindsDuplicates()
+        Using d As New SampleDelivery
+            Dim short_path As String = "<成果物ファイルパス>SURVEY/KITEN/OTHRS/KT1.PDF</成果物ファイルパス>"
+            d.Edit("SURVEY/SURVEY.XML", "<成果物ファイルパス>SURVEY/KITEN/OTHRS/KTN01001.PDF</成果物ファイルパス>", short_path & short_path)
+            d.Open()
+            Dim errs = d.Check("SURVEY/SURVEY.XML", "SURVEY")
+            Assert.True(SampleDelivery.Has(errs, "成果物ファイルパス", "MCode399"), SampleDelivery.Lines(errs))
         End Using
     End Sub
 
