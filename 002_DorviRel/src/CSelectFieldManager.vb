@@ -13,6 +13,14 @@ Public Class CSelectFieldManager
 	End Property
 
 	'-------------------------------------------------------------
+	'	ファイル名とDtdに対応する xml_info 要素（なければ Nothing）
+	'	属性値を比べるので、どのファイル名でも探せる
+	'-------------------------------------------------------------
+	Private Function FindXmlInfo(ByVal file_name As String, ByVal dtd_apply_basis As String) As System.Xml.XmlNode
+		Return m_TargetDom.SelectNodes("root_info/xml_info").Cast(Of System.Xml.XmlElement)().FirstOrDefault(Function(n) n.GetAttribute("Name") = file_name AndAlso n.GetAttribute("Dtd") = dtd_apply_basis)
+	End Function
+
+	'-------------------------------------------------------------
 	'	最小限の設定内容を作る
 	'-------------------------------------------------------------
 	Private Function MakeMinConfigure(ByVal target_path As String) As Boolean
@@ -61,8 +69,7 @@ Public Class CSelectFieldManager
 			' share one entry.
 			Dim file_name As String = System.IO.Path.GetFileName(target_xml_path)
 
-			' The entry is matched by comparing attribute values, so any file name can be looked up.
-			Dim file_node As System.Xml.XmlNode = m_TargetDom.SelectNodes("root_info/xml_info").Cast(Of System.Xml.XmlElement)().FirstOrDefault(Function(n) n.GetAttribute("Name") = file_name AndAlso n.GetAttribute("Dtd") = dtd_apply_basis)
+			Dim file_node As System.Xml.XmlNode = FindXmlInfo(file_name, dtd_apply_basis)
 			If file_node Is Nothing Then
 				Return (False)
 			End If
@@ -114,7 +121,7 @@ Public Class CSelectFieldManager
 
 			Dim file_name As String = System.IO.Path.GetFileName(target_xml_path)
 
-			Dim file_node As System.Xml.XmlNode = m_TargetDom.SelectNodes("root_info/xml_info").Cast(Of System.Xml.XmlElement)().FirstOrDefault(Function(n) n.GetAttribute("Name") = file_name AndAlso n.GetAttribute("Dtd") = dtd_apply_basis)
+			Dim file_node As System.Xml.XmlNode = FindXmlInfo(file_name, dtd_apply_basis)
 			Dim root_node As System.Xml.XmlNode = m_TargetDom.SelectSingleNode("root_info")
 			' A settings file without root_info cannot be saved into, so it fails here.
 			If root_node Is Nothing Then
