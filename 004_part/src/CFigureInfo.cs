@@ -1,5 +1,4 @@
 using System;
-using System.Runtime.InteropServices;
 using System.Collections;
 namespace P21Tester;
 
@@ -107,7 +106,7 @@ public class CFigureInfo : IComparer
     /// Any属性比較モードを設定する
     /// </summary>
     /// <param name="value">Any属性比較モード</param>
-    public static void SetCompareAnyMode([MarshalAs(UnmanagedType.U1)] bool value)
+    public static void SetCompareAnyMode(bool value)
     {
         // Applies process-wide to every later Compare call.
         m_IsCompareAnyMode = value;
@@ -117,7 +116,7 @@ public class CFigureInfo : IComparer
     /// 線と文字の種線を無効とする比較モードを設定する
     /// </summary>
     /// <param name="value">線と文字の種線を無効とする比較モード</param>
-    public static void SetCompareDisableTypeMode([MarshalAs(UnmanagedType.U1)] bool value)
+    public static void SetCompareDisableTypeMode(bool value)
     {
         m_IsDisableTypeMode = value;
     }
@@ -126,7 +125,7 @@ public class CFigureInfo : IComparer
     /// 図式外定義シンボルを調整する
     /// </summary>
     /// <param name="value">図式外定義シンボル</param>
-    public static void SetIsExternallyDefinedSymbol([MarshalAs(UnmanagedType.U1)] bool value)
+    public static void SetIsExternallyDefinedSymbol(bool value)
     {
         // When on, this mode takes priority over the disable-type mode in Compare.
         m_IsExternallyDefinedSymbol = value;
@@ -138,9 +137,7 @@ public class CFigureInfo : IComparer
     /// <param name="value">線タイプ属性（true：線タイプ属性）</param>
     public bool IsLineType
     {
-        [return: MarshalAs(UnmanagedType.U1)]
         get { return m_IsLineType; }
-        [param: MarshalAs(UnmanagedType.U1)]
         set { m_IsLineType = value; }
     }
 
@@ -332,7 +329,6 @@ public class CFigureInfo : IComparer
     /// </summary>
     /// <param name="target_compare">比較対象</param>
     /// <returns>true:等しい false:等しくない</returns>
-    [return: MarshalAs(UnmanagedType.U1)]
     public override bool Equals(object target_compare)
     {
         // 同じオブジェクトが格納されていた場合はtrue

@@ -50,7 +50,6 @@ public class CRuleInfo
     /// <param name="target_layer_name">レイヤー名</param>
     /// <param name="substring_num">接頭語が存在するか判断する区切り数</param>
     /// <returns>true:存在する false:存在しない</returns>
-    [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
     public bool IsExistLayerName(string target_layer_name, int substring_num)
     {
         // レイヤー名が存在するかを返却する
@@ -121,7 +120,6 @@ public class CRuleInfo
     /// <param name="work_kind">工種（土木、港湾、機械、電通）</param>
     /// <param name="drawing_kind">図面種類（2文字）</param>
     /// <returns>true:ルールあり false:図面種類のルールなし</returns>
-    [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
     public bool Load(string rule_path, string work_kind, string drawing_kind)
     {
         m_LayerNames = new List<String>();

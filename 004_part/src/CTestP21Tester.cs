@@ -39,7 +39,6 @@ public class CTestP21Tester
     /// <param name="work_kind">工種（土木、港湾、機械、電通）</param>
     /// <param name="drawing_kind">図面種類（2文字）</param>
     /// <returns>true:チェックした false:図面種類のルールがない</returns>
-    [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
     public bool Execute(string p21_path, string rule_path, string work_kind, string drawing_kind)
     {
         m_SxfInfo = new CTestSxfInfo();

@@ -176,7 +176,6 @@ public class CTestSxfInfo
     /// </summary>
     /// <param name="user_definition">レイヤー名</param>
     /// <returns>true:チェックOK false：エラー</returns>
-    [return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
     public bool CheckUserdefinitionString(string user_definition)
     {
         // An empty name passes, since the loop never runs.
