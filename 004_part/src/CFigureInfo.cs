@@ -243,7 +243,6 @@ public class CFigureInfo : IComparer
     {
         // Compare is an equality test, not an ordering: it returns only 0 or -1, so sorting with
         // it gives no consistent order.
-        const bool TRUE = true;
 
         // A cast of a non-figure object throws InvalidCastException, so null gives -1 but a wrong
         // type never does.
@@ -260,7 +259,7 @@ public class CFigureInfo : IComparer
         }
 
         // Any属性比較モードの場合
-        if (m_IsCompareAnyMode == TRUE)
+        if (m_IsCompareAnyMode)
         {
             // 線色がAny属性だった場合は同じ
             if (lhs.m_Color == ANY_COLOR_CODE)
@@ -275,7 +274,7 @@ public class CFigureInfo : IComparer
         }
 
         // 図式外定義シンボルの場合
-        if (m_IsExternallyDefinedSymbol == TRUE)
+        if (m_IsExternallyDefinedSymbol)
         {
             // 図式外定義シンボルの場合
             if (rhs.m_Type == EXTERNALLY_DEFINED_SYMBOL_CODE)
@@ -301,14 +300,13 @@ public class CFigureInfo : IComparer
         }
 
         // 線と文字の種線を無効とする比較モードの場合
-        if (m_IsDisableTypeMode == TRUE)
+        if (m_IsDisableTypeMode)
         {
             // 線色が同じだった場合は同じ
             int result = 0;
             if (lhs.m_Color != rhs.m_Color)
             {
-                // ~0 is -1, so this mode returns -1 when the colours differ and 0 when they match.
-                result = ~result;
+                result = -1;
             }
             return result;
         }
