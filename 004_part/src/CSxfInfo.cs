@@ -99,7 +99,7 @@ public class CSxfInfo
     /// レイヤー名のユーザー定義を文字数にて検証を行う
     /// </summary>
     /// <param name="user_definition">レイヤー名</param>
-    /// <returns>0:チェックOK 1：エラー</returns>
+    /// <returns>バイト数</returns>
     public int CheckUserdefinitionByte(string user_definition)
     {
         // Returns a byte length, not a pass/fail flag: each listed character counts 1 and any
@@ -118,8 +118,6 @@ public class CSxfInfo
             // empty name returns 0.
             for (int j = 0; j < sjis_code.Length; j++)
             {
-                string letter = user_definition.Substring(i, 1);
-                string code = sjis_code.Substring(j, 1);
                 // Comparison is by single UTF-16 unit, so a surrogate pair counts as two
                 // characters and adds 4.
                 if (user_definition.Substring(i, 1) == sjis_code.Substring(j, 1))
