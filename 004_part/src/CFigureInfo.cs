@@ -15,7 +15,7 @@ public class CFigureInfo : IComparer
     /// <summary>
     /// 単純線の種線コード
     /// </summary>
-    private const int SOLID_LINE_CODE = 1;
+    internal const int SOLID_LINE_CODE = 1;
 
     /// <summary>
     /// 図式外定義シンボルの種線コード

@@ -141,7 +141,7 @@ public class CTestSxfInfo
     public int CheckUserdefinitionByte(string user_definition)
     {
         // Returns a byte length using the same rule as the main class: 1 for each listed character
-        // and 2 for any other, so "A-ア" gives 3.
+        // and 2 for any other, so "A-ア" gives 4.
         int byte_count = 0;
 
         // 1バイトとして数える文字
@@ -329,7 +329,7 @@ public class CTestSxfInfo
         if (feature_name == "TEXT" || is_symbol)
         {
             figure.Str = args.Count > 3 ? args[3] : "";
-            figure.Type = is_symbol ? rule.GetTypeCode("continuous", 1) : 0;
+            figure.Type = is_symbol ? rule.GetTypeCode("continuous", CFigureInfo.SOLID_LINE_CODE) : 0;
         }
         else if (feature_name == "POINT_MARKER" || m_DisableTypeCheckFeatureList.Contains(feature_name))
         {
