@@ -31,7 +31,7 @@ Public Class ScheduleManage
 
     ''' <summary>
     ''' Reloads the schedule, keeps one FileTrans per AGR_NO, and advances statuses so that at most
-    ''' one item is TRANSFERRING. Returns False if the load or the save fails.
+    ''' one item is 実行中. Returns False if the load or the save fails.
     ''' </summary>
     Public Function Update() As Boolean
         Dim bRetCode As Boolean
@@ -42,7 +42,7 @@ Public Class ScheduleManage
             Return False
         End If
 
-        ' A TRANSFERRING status can only be left over from a previous run on the first call. On
+        ' A 実行中 status can only be left over from a previous run on the first call. On
         ' later calls it marks the live transfer and must not be touched.
         If m_bFirstUpdate Then
             ' 起動時にロード直後に転送中フラグが上がっていたら転送はキャンセルされたとみなす
@@ -99,7 +99,7 @@ Public Class ScheduleManage
             End If
         Next
 
-        ' Upload items in HOLD start or queue at once, before the start-time check, so they are
+        ' 即時 items in 未転送 start or queue at once, before the start-time check, so they are
         ' never failed for being late.
         For Each sc As DorviRel.ScheduleItem In m_ScheduleList.Items
             ' 定期ファイル配信でかつ、状態がHOLD時（先頭で定期はHOLD）
@@ -161,7 +161,7 @@ Public Class ScheduleManage
         Dim bRetCode As Boolean
         Dim bChangeFlg As Boolean = False
 
-        ' Only the first TRANSFERRING item is uploaded. Item throws if Update has not yet added a
+        ' Only the first 実行中 item is uploaded. Item throws if Update has not yet added a
         ' FileTrans for its AGR_NO.
         For i As Integer = 0 To (m_ScheduleList.Items.Count - 1)
             Dim sc As DorviRel.ScheduleItem = m_ScheduleList.Items.Item(i)
@@ -196,7 +196,7 @@ Public Class ScheduleManage
     End Function
 
     ''' <summary>
-    ''' Returns the first TRANSFERRING item in list order, or Nothing when idle. Callers use it as
+    ''' Returns the first 実行中 item in list order, or Nothing when idle. Callers use it as
     ''' the busy check.
     ''' </summary>
     Public Function isTransferring() As DorviRel.ScheduleItem
@@ -232,7 +232,7 @@ Public Class ScheduleManage
 
     Private Sub File_EndTransfer(ByVal sender As Object, ByVal e As EventTransArgs)
         Dim sc As DorviRel.ScheduleItem = m_ScheduleList.FindItem(DirectCast(sender, FileTrans).AGR_NO)
-        ' FINISHED items are removed from the list by the next Transfer call.
+        ' 転送済 items are removed from the list by the next Transfer call.
         sc.EndTime = Now
         sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.転送済
         m_ScheduleList.Save()
@@ -244,7 +244,7 @@ Public Class ScheduleManage
         Dim sc As DorviRel.ScheduleItem = m_ScheduleList.FindItem(DirectCast(sender, FileTrans).AGR_NO)
         sc.ErrorMsg = e.Message
         sc.ErrorTitle = "転送中にエラーが発生しました"
-        ' Unlike FINISHED items, ERROR items are not removed by Transfer.
+        ' Unlike 転送済 items, 転送失敗 items are not removed by Transfer.
         sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.転送失敗
         m_ScheduleList.Save()
 

@@ -115,8 +115,8 @@ Public Class frmMain
 			If schedule.Status = ScheduleItem.EN_TRANS_STATUS.実行中 Or _
 			schedule.Status = ScheduleItem.EN_TRANS_STATUS.転送待ち Or _
 			schedule.Status = ScheduleItem.EN_TRANS_STATUS.未転送 Then
-				' Logoff or shutdown is refused while any item is transferring, scheduled or in
-				' NONE. Failed items do not block it.
+				' Logoff or shutdown is refused while any item is 実行中, 転送待ち or
+				' 未転送. Failed items do not block it.
 				e.Cancel = True
 				NotifyIcon1.ShowBalloonTip(90000, msg & "を中止しました", "電子成果品の転送がスケジュールされています。" & vbCr & msg & "を行う場合、本システムを終了してください。", ToolTipIcon.Info)
 				Return
