@@ -9,7 +9,7 @@ Public Class frmMain
     Private WithEvents m_TimerTrans As System.Windows.Forms.Timer
 	Private WithEvents m_fmSchedule As frmSchedule = Nothing			  '転送スケジュール画面
 	Private m_winsize As New Point(0, 0)
-	Private m_wispos As New Point(0, 0)
+	Private m_winpos As New Point(0, 0)
 	Private m_TimerLock As Boolean = False
 
 	Private Sub frmMain_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
@@ -55,7 +55,7 @@ Public Class frmMain
 			If (Not m_winsize.X = 0 And Not m_winsize.Y = 0) Then
 				m_fmSchedule.Width = m_winsize.X
 				m_fmSchedule.Height = m_winsize.Y
-				m_fmSchedule.Location = m_wispos
+				m_fmSchedule.Location = m_winpos
 			End If
 		Else
 			m_fmSchedule.Activate()
@@ -127,8 +127,8 @@ Public Class frmMain
 	Private Sub m_fmSchedule_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles m_fmSchedule.FormClosing
 		m_winsize.X = m_fmSchedule.Width
 		m_winsize.Y = m_fmSchedule.Height
-		m_wispos.X = m_fmSchedule.Location.X
-		m_wispos.Y = m_fmSchedule.Location.Y
+		m_winpos.X = m_fmSchedule.Location.X
+		m_winpos.Y = m_fmSchedule.Location.Y
 		' Clearing the field lets the schedule menu create a new window.
 		Me.m_fmSchedule = Nothing
 	End Sub
