@@ -142,14 +142,14 @@ Public Class frmMain
 			Exit Sub
 		End If
 
-		Dim isKeyProc As Boolean = False
+		Dim hasSchedule As Boolean = False
 		For Each sc As ScheduleItem In m_ScheduleManager.ScheduleList.Items
 			'転送スケジュールの有無を確認(転送失敗は無視)
 			If (sc.Status = ScheduleItem.EN_TRANS_STATUS.転送待ち Or sc.Status = ScheduleItem.EN_TRANS_STATUS.未転送) Then
-				isKeyProc = True
+				hasSchedule = True
 			End If
 		Next
-		If (isKeyProc) Then
+		If (hasSchedule) Then
 			Me.menuSchedule_Click(sender, e)
 			If MsgBox("電子成果品の転送がスケジュールされています。" & vbCr & "終了してもよろしいですか？", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "終了確認") <> MsgBoxResult.Yes Then
 				Exit Sub
