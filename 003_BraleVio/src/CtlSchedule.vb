@@ -96,7 +96,7 @@ Public Class CtlSchedule
     ''' The rectangle starts on the last pixel row and runs below the control. Only its top edge
     ''' shows, as a line along the bottom: at 761x106 that is row 105, x 0 to 760.
     ''' </summary>
-    Private Sub ALabel_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub CtlSchedule_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         'ボーダーを描画する
         Dim p As New System.Drawing.Pen(Color.DarkGray, 1)
         e.Graphics.DrawRectangle(p, 0, Me.Height - 1, Me.Width - 1, Me.Height - 1)
