@@ -25,7 +25,7 @@ Partial Class CtlSchedule
     'コード エディタを使って変更しないでください。
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.dtScheduleStatTime = New System.Windows.Forms.DateTimePicker()
+        Me.dtScheduleStartTime = New System.Windows.Forms.DateTimePicker()
         Me.btnDelete = New System.Windows.Forms.Button()
         Me.prgBar = New System.Windows.Forms.ProgressBar()
         Me.btnError = New System.Windows.Forms.Button()
@@ -43,16 +43,16 @@ Partial Class CtlSchedule
         Me.btnDtEdit = New System.Windows.Forms.Button()
         Me.SuspendLayout()
         '
-        'dtScheduleStatTime
+        'dtScheduleStartTime
         '
-        Me.dtScheduleStatTime.CustomFormat = "yyyy/MM/dd HH:mm:ss"
-        Me.dtScheduleStatTime.Enabled = False
-        Me.dtScheduleStatTime.Format = System.Windows.Forms.DateTimePickerFormat.Custom
-        Me.dtScheduleStatTime.Location = New System.Drawing.Point(131, 74)
-        Me.dtScheduleStatTime.Name = "dtScheduleStatTime"
-        Me.dtScheduleStatTime.ShowUpDown = True
-        Me.dtScheduleStatTime.Size = New System.Drawing.Size(155, 20)
-        Me.dtScheduleStatTime.TabIndex = 5
+        Me.dtScheduleStartTime.CustomFormat = "yyyy/MM/dd HH:mm:ss"
+        Me.dtScheduleStartTime.Enabled = False
+        Me.dtScheduleStartTime.Format = System.Windows.Forms.DateTimePickerFormat.Custom
+        Me.dtScheduleStartTime.Location = New System.Drawing.Point(131, 74)
+        Me.dtScheduleStartTime.Name = "dtScheduleStartTime"
+        Me.dtScheduleStartTime.ShowUpDown = True
+        Me.dtScheduleStartTime.Size = New System.Drawing.Size(155, 20)
+        Me.dtScheduleStartTime.TabIndex = 5
         '
         'btnDelete
         '
@@ -280,7 +280,7 @@ Partial Class CtlSchedule
         Me.Controls.Add(Me.btnDelete)
         Me.Controls.Add(Me.lblStatus)
         Me.Controls.Add(Me.ALabel6)
-        Me.Controls.Add(Me.dtScheduleStatTime)
+        Me.Controls.Add(Me.dtScheduleStartTime)
         Me.Controls.Add(Me.ALabel5)
         Me.Controls.Add(Me.lblWorkName)
         Me.Controls.Add(Me.ALabel3)
@@ -299,7 +299,7 @@ Partial Class CtlSchedule
     Friend WithEvents ALabel3 As BraleVio.ALabel
     Friend WithEvents lblWorkName As BraleVio.ALabel
     Friend WithEvents ALabel5 As BraleVio.ALabel
-    Friend WithEvents dtScheduleStatTime As System.Windows.Forms.DateTimePicker
+    Friend WithEvents dtScheduleStartTime As System.Windows.Forms.DateTimePicker
     Friend WithEvents ALabel6 As BraleVio.ALabel
     Friend WithEvents lblStatus As BraleVio.ALabel
     Friend WithEvents btnDelete As System.Windows.Forms.Button

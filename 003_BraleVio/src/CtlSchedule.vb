@@ -51,7 +51,7 @@ Public Class CtlSchedule
         lblAgrNo.Text = m_Schedule.EntryData.AGR_NO
         lblWorkName.Text = m_Schedule.WorkName
 
-        dtScheduleStatTime.Value = m_Schedule.ScheduleStartTime
+        dtScheduleStartTime.Value = m_Schedule.ScheduleStartTime
         lblStatus.Text = m_Schedule.Status.ToString
 
         ' Every state starts from enabled buttons and a hidden error button, because each case
@@ -194,22 +194,22 @@ Public Class CtlSchedule
 
     Private Sub btnDtEdit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDtEdit.Click
         ' First click unlocks the picker. The second click commits the value and locks it again.
-        If dtScheduleStatTime.Enabled = False Then
-            dtScheduleStatTime.Enabled = True
+        If dtScheduleStartTime.Enabled = False Then
+            dtScheduleStartTime.Enabled = True
             btnDtEdit.Text = "決定"
             Return
         End If
 
         ' On a No answer the picker stays enabled and the button keeps showing 決定, so the user can
         ' retry.
-        If dtScheduleStatTime.Value <> m_Schedule.ScheduleStartTime Then
+        If dtScheduleStartTime.Value <> m_Schedule.ScheduleStartTime Then
             '問い合わせ
             If DorviRel.CLog.WriteMessage(DorviRel.CLog.Level.INFO, "開始予定時刻の変更を行います。" + vbNewLine + "よろしいですか？", _
                                           "開始時刻設定", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) <> Windows.Forms.DialogResult.Yes Then
                 Return
             End If
 
-            m_Schedule.ScheduleStartTime = dtScheduleStatTime.Value
+            m_Schedule.ScheduleStartTime = dtScheduleStartTime.Value
             ' Only a future time resets the entry to a fresh automatic 未転送 with its error cleared.
             ' A past time keeps the status and error text.
             If m_Schedule.ScheduleStartTime > Now Then
@@ -221,7 +221,7 @@ Public Class CtlSchedule
             m_scm.ScheduleList.Save()
         End If
 
-        dtScheduleStatTime.Enabled = False
+        dtScheduleStartTime.Enabled = False
         btnDtEdit.Text = "変更"
     End Sub
 
