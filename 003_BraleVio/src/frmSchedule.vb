@@ -24,7 +24,6 @@ Public Class frmSchedule
             ctl.Dispose()
         Next
         pnlFrame.Controls.Clear()
-        pnlFrame.Controls.Clear()
         For Each sc As DorviRel.ScheduleItem In m_ScheduleManager.ScheduleList.Items
             Dim ft As FileTrans = m_ScheduleManager.TransFuncList(sc.EntryData.AGR_NO)
             Dim ctl As New CtlSchedule
