@@ -105,7 +105,7 @@ Public Class ScheduleManage
             ' 定期ファイル配信でかつ、状態がHOLD時（先頭で定期はHOLD）
             If sc.Type = DorviRel.ScheduleItem.EN_TRANS_TYPE.即時 And sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.未転送 Then
                 ' 転送チェック
-                If isTransferring() Is Nothing Then
+                If GetTransferringItem() Is Nothing Then
                     sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.実行中
                 Else
                     sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.転送待ち
@@ -129,7 +129,7 @@ Public Class ScheduleManage
                     sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.転送失敗
                 Else
                     ' 転送チェック
-                    If isTransferring() Is Nothing Then
+                    If GetTransferringItem() Is Nothing Then
                         sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.実行中
                     Else
                         sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.転送待ち
@@ -138,7 +138,7 @@ Public Class ScheduleManage
                 bChangeFlg = True
             End If
             ' 待機中で転送中がない場合は転送開始
-            If sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.転送待ち And isTransferring() Is Nothing Then
+            If sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.転送待ち And GetTransferringItem() Is Nothing Then
                 sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.実行中
                 bChangeFlg = True
             End If
@@ -199,7 +199,7 @@ Public Class ScheduleManage
     ''' Returns the first 実行中 item in list order, or Nothing when idle. Callers use it as
     ''' the busy check.
     ''' </summary>
-    Public Function isTransferring() As DorviRel.ScheduleItem
+    Public Function GetTransferringItem() As DorviRel.ScheduleItem
         For Each sc As DorviRel.ScheduleItem In m_ScheduleList.Items
             If sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.実行中 Then
                 Return sc
@@ -208,7 +208,7 @@ Public Class ScheduleManage
         Return Nothing
     End Function
 
-    Public Function isStandby() As DorviRel.ScheduleItem
+    Public Function GetStandbyItem() As DorviRel.ScheduleItem
         For Each sc As DorviRel.ScheduleItem In m_ScheduleList.Items
             If sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.転送待ち Then
                 Return sc

@@ -136,7 +136,7 @@ Public Class frmMain
 	Private Sub menuExit_Click(sender As Object, e As System.EventArgs) Handles menuExit.Click
 		' Exit is refused while a transfer is running. The schedule window is opened first so the
 		' user can see it.
-		If (Not Me.m_ScheduleManager.isTransferring() Is Nothing) Then
+		If (Not Me.m_ScheduleManager.GetTransferringItem() Is Nothing) Then
 			Me.menuSchedule_Click(sender, e)
 			MsgBox("現在電子成果品の転送中です。" & vbCr & "転送完了後に再度操作してください。", MsgBoxStyle.Information, "終了できません")
 			Exit Sub
