@@ -62,7 +62,7 @@ Public Class ScheduleManage
             Next
         End If
 
-        Dim List As New Hashtable
+        Dim itemsByAgrNo As New Hashtable
         For Each si As DorviRel.ScheduleItem In m_ScheduleList.Items
             If m_TransFuncList.ContainsKey(si.EntryData.AGR_NO) = False Then
                 Dim ft As New FileTrans(si.EntryData.AGR_NO)
@@ -80,7 +80,7 @@ Public Class ScheduleManage
             End If
             ' Hashtable.Add throws if two items share an AGR_NO, so AGR_NO must be unique in the
             ' list.
-            List.Add(si.EntryData.AGR_NO, si)
+            itemsByAgrNo.Add(si.EntryData.AGR_NO, si)
         Next
 
         ' m_ScheduleListにないデータを消去
@@ -89,7 +89,7 @@ Public Class ScheduleManage
             ' loop. Detaching the handlers stops a dropped FileTrans from calling back into this
             ' instance.
             Dim key As String = m_TransFuncList.Keys.ElementAtOrDefault(i)
-            If List.ContainsKey(key) = False Then
+            If itemsByAgrNo.ContainsKey(key) = False Then
                 Dim ft As FileTrans = m_TransFuncList.Item(key)
                 RemoveHandler ft.StartTransfer, AddressOf Me.File_StartTransfer
                 RemoveHandler ft.Transferring, AddressOf Me.File_Transferring
@@ -166,10 +166,10 @@ Public Class ScheduleManage
         For i As Integer = 0 To (m_ScheduleList.Items.Count - 1)
             Dim sc As DorviRel.ScheduleItem = m_ScheduleList.Items.Item(i)
             If sc.Status = DorviRel.ScheduleItem.EN_TRANS_STATUS.実行中 Then
-                Dim rf As FileTrans = m_TransFuncList.Item(sc.EntryData.AGR_NO)
+                Dim ft As FileTrans = m_TransFuncList.Item(sc.EntryData.AGR_NO)
 
                 ' 実行管理クラスを実行
-                rf.Upload(Me)
+                ft.Upload(Me)
                 bChangeFlg = True
                 Exit For
             End If
