@@ -39,14 +39,14 @@ Imports System.Threading
     End Sub
 
     Private Sub Installer1_AfterInstall(ByVal sender As Object, ByVal e As System.Configuration.Install.InstallEventArgs) Handles Me.AfterInstall
-        Dim sInstaller As String = ""
+        Dim sExePath As String = ""
         Using key As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Run", True)
             Dim sDir As String = Context.Parameters("dir").Replace("\\", "\")
             If Microsoft.VisualBasic.Right(sDir, 1) <> "\" Then
                 sDir = sDir & "\"
             End If
-            sInstaller = sDir & "BraleVio.exe"
-            key.SetValue(S_SOURCE, sInstaller & " delay=120")
+            sExePath = sDir & "BraleVio.exe"
+            key.SetValue(S_SOURCE, sExePath & " delay=120")
         End Using
 
         Dim sAppData As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "SCOPE", "Dc_System4")
@@ -56,7 +56,7 @@ Imports System.Threading
         If Not Me.GetProcess Is Nothing Then
             Exit Sub
         Else
-            System.Diagnostics.Process.Start(sInstaller)
+            System.Diagnostics.Process.Start(sExePath)
         End If
     End Sub
 
