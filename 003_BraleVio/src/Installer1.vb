@@ -86,7 +86,7 @@ Imports System.Threading
         IO.Directory.Delete(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "SCOPE", "Dc_System4"), True)
     End Sub
 
-    Public Sub SetACL(sInstallFolder As String)
+    Public Sub SetACL(sDataFolder As String)
         Dim sTarget As String
         Dim security As DirectorySecurity
         Dim everyone As SecurityIdentifier
@@ -96,7 +96,7 @@ Imports System.Threading
             Exit Sub
         End If
 
-        sTarget = Path.GetDirectoryName(sInstallFolder)
+        sTarget = Path.GetDirectoryName(sDataFolder)
         everyone = New SecurityIdentifier(WellKnownSidType.WorldSid, Nothing)
         security = Directory.GetAccessControl(sTarget)
         security.AddAccessRule(New FileSystemAccessRule(everyone, FileSystemRights.Modify Or FileSystemRights.Synchronize, _
