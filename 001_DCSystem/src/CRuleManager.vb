@@ -30,9 +30,9 @@ Public Class CRuleManager
     ''' ルール定義XMLドキュメントをロード
     ''' </summary>
     ''' <param name="target_xml_fullname">チェック対象ファイル名（フルパス）</param>
-    ''' <param name="muti_year_record">年度管理レコード</param>
+    ''' <param name="multi_year_record">年度管理レコード</param>
     ''' <remarks>ロードされルールdomは、m_RuleDomMapで管理します。</remarks>
-    Public Function GetRuleDom(ByVal target_xml_fullname As String, ByVal muti_year_record As CMultiYearRecord) As XmlDocument
+    Public Function GetRuleDom(ByVal target_xml_fullname As String, ByVal multi_year_record As CMultiYearRecord) As XmlDocument
 
         ' Only the file name picks the rule file; the folder part of the path plays no role.
         Dim rule_basename As String = IO.Path.GetFileName(target_xml_fullname)
@@ -54,7 +54,7 @@ Public Class CRuleManager
         ' Each year has its own rule file, so the year is part of the key. For example,
         ' DRAWING123.XML in year R04_03 gives the key "DRAWING.XML@R04_03" and loads
         ' DRAWING_R04_03.XML from the rule folder.
-        Dim rule_map_key As String = rule_basename + "@" + muti_year_record.JpYear
+        Dim rule_map_key As String = rule_basename + "@" + multi_year_record.JpYear
 
         Dim rule_dom As XmlDocument = Nothing
         If m_RuleDomMap.TryGetValue(rule_map_key, rule_dom) = True Then
@@ -62,7 +62,7 @@ Public Class CRuleManager
         End If
 
         '　ルールXMLファイルを読む
-        Dim rule_file_name As String = CFiles.GetRuleDir() + "\" + IO.Path.GetFileNameWithoutExtension(rule_basename) + "_" + muti_year_record.JpYear + ".XML"
+        Dim rule_file_name As String = CFiles.GetRuleDir() + "\" + IO.Path.GetFileNameWithoutExtension(rule_basename) + "_" + multi_year_record.JpYear + ".XML"
         ' Only a successful load is added to the map, so a missing or broken rule file is tried
         ' again on the next call and gives Nothing each time it fails.
         Try
@@ -318,8 +318,8 @@ Public Class CRuleManager
                 Dim rule_text As String = rule_node.InnerText
 
                 ' チェック対象XMLに必須項目があるかチェックする。XMLNodeにVALUE値は存在しないので除外
-                Dim check_xport As String = "//" + rule_node.Name
-                Dim include_rule_node As XmlNode = check_target_dom.SelectSingleNode(check_xport)
+                Dim check_xpath As String = "//" + rule_node.Name
+                Dim include_rule_node As XmlNode = check_target_dom.SelectSingleNode(check_xpath)
                 ' チェック対象XMLに存在しないならば、エラー報告
                 If include_rule_node Is Nothing = True Then
                     ' add error message

@@ -435,7 +435,7 @@ Partial Public Class CTargetNode
         End If
 
         Try
-            Dim speckPattern = m_CurrentCheckFunc.ArgTagNameList(0)
+            Dim specPattern = m_CurrentCheckFunc.ArgTagNameList(0)
 
             'ファイル一覧を取得
             Dim filelist = CUtility.GetFiles(Me.m_Value, "*.*")
@@ -446,7 +446,7 @@ Partial Public Class CTargetNode
                 'ファイル名部分を取得
                 Dim file_name = Path.GetFileName(file_path)
                 'ファイル名部分を比較
-                If Not CUtility.IsMatch(file_name, speckPattern) Then
+                If Not CUtility.IsMatch(file_name, specPattern) Then
                     Dim target_node As CTargetNode = DeepCopy()
                     target_node.Value += "\" + file_name
                     Dim errItem = New CErrNodeMsg(CExternalMessage.Msg(446), {target_node})
@@ -490,7 +490,7 @@ Partial Public Class CTargetNode
         End If
 
         Try
-            Dim speckPattern = m_CurrentCheckFunc.ArgTagNameList(0)
+            Dim specPattern = m_CurrentCheckFunc.ArgTagNameList(0)
             Dim msg_arg = m_CurrentCheckFunc.ArgTagNameList(1)
 
             'ファイル一覧を取得
@@ -515,7 +515,7 @@ Partial Public Class CTargetNode
                 End If
 
                 'ファイル名部分を比較
-                If Not CUtility.IsMatch(file_name, speckPattern) Then
+                If Not CUtility.IsMatch(file_name, specPattern) Then
                     Dim target_node As CTargetNode = DeepCopy()
                     target_node.Value += "\" + file_name
                     ' The prefix picks a dedicated message. StartsWith is case-sensitive, so a

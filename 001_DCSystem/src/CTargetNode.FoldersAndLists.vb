@@ -273,8 +273,8 @@ Partial Public Class CTargetNode
   ''' <param name="displayFolderName">フォルダ名(エラーメッセージに表示する文字列)</param>
   ''' <param name="folderName">フォルダ名</param>
   ''' <param name="relativePath">フォルダ相対パス</param>
-  ''' <param name="isNessessaryHalfWidthAlphanumericCapitalLetter">半角英数大文字であることの必要性</param>
-  Public Function CheckExistFolderMain(ByVal err_file_info As CErrFileInfo, ByVal displayFolderName As String, ByVal folderName As String, ByVal relativePath As String, ByVal isNessessaryHalfWidthAlphanumericCapitalLetter As Boolean) As Boolean
+  ''' <param name="isNecessaryHalfWidthAlphanumericCapitalLetter">半角英数大文字であることの必要性</param>
+  Public Function CheckExistFolderMain(ByVal err_file_info As CErrFileInfo, ByVal displayFolderName As String, ByVal folderName As String, ByVal relativePath As String, ByVal isNecessaryHalfWidthAlphanumericCapitalLetter As Boolean) As Boolean
     Call CLog.WriteLine(CLog.Level.Debug, "start")
 
     Try
@@ -318,7 +318,7 @@ Partial Public Class CTargetNode
       Else
         ' And does not short-circuit, so the name scan also runs when the flag is False. Its
         ' result only matters when the flag is True.
-        If isNessessaryHalfWidthAlphanumericCapitalLetter And Not IsHalfWidthAlphanumericCapitalLetterFolderName(folderName, absolutePath) Then
+        If isNecessaryHalfWidthAlphanumericCapitalLetter And Not IsHalfWidthAlphanumericCapitalLetterFolderName(folderName, absolutePath) Then
           'フォルダ名が半角英数大文字以外の場合
           err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.F466), displayFolderName), {Me}))
         End If

@@ -223,38 +223,38 @@ Partial Public Class CTargetNode
             sokuryo_xml_tags(no) = m_CurrentCheckFunc.GetRefNodeList(tag_name(no))
         Next no
 
-        Dim exit_list(9) As Boolean
+        Dim exist_list(9) As Boolean
         For no = 1 To 9
             ' A tag counts as filled only if its first node has a non-empty value. Any later nodes
             ' are ignored.
             If (sokuryo_xml_tags(no).Count > 0) AndAlso (Not String.IsNullOrEmpty(sokuryo_xml_tags(no)(0).Value)) Then
-                exit_list(no) = True
+                exist_list(no) = True
             Else
-                exit_list(no) = False
+                exist_list(no) = False
             End If
         Next no
 
-        Dim header_exit As Boolean = exit_list(1) Or exit_list(2) Or exit_list(3) Or exit_list(4)
-        Dim none_header_exit As Boolean = exit_list(5) Or exit_list(6) Or exit_list(7) Or exit_list(8) Or exit_list(9)
+        Dim header_exist As Boolean = exist_list(1) Or exist_list(2) Or exist_list(3) Or exist_list(4)
+        Dim none_header_exist As Boolean = exist_list(5) Or exist_list(6) Or exist_list(7) Or exist_list(8) Or exist_list(9)
 
         'XMLノードと一致するタグに値が一つもなかった場合、エラーメッセージを作成する
-        If Not header_exit And Not none_header_exit Then
+        If Not header_exist And Not none_header_exist Then
             err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode390), Me))
             Return True
         End If
 
         '日本測地系2011に"日本測地系2000"及び"日本測地系2000（国家座標、西暦年月日）”を含む場合
-        If header_exit Then
-            If Not exit_list(1) Then
+        If header_exist Then
+            If Not exist_list(1) Then
                 err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), FirstNodeOrMe(sokuryo_xml_tags(1))))
             End If
-            If Not exit_list(2) Then
+            If Not exist_list(2) Then
                 err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), FirstNodeOrMe(sokuryo_xml_tags(2))))
             End If
-            If Not exit_list(3) Then
+            If Not exist_list(3) Then
                 err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), FirstNodeOrMe(sokuryo_xml_tags(3))))
             End If
-            If Not exit_list(4) Then
+            If Not exist_list(4) Then
                 err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), FirstNodeOrMe(sokuryo_xml_tags(4))))
             End If
 
@@ -263,20 +263,20 @@ Partial Public Class CTargetNode
         End If
 
         '日本測地系2011に"日本測地系2000"及び"日本測地系2000（国家座標、西暦年月日）”を含まない場合
-        If none_header_exit Then
-            If Not exit_list(5) Then
+        If none_header_exist Then
+            If Not exist_list(5) Then
                 err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), FirstNodeOrMe(sokuryo_xml_tags(5))))
             End If
-            If Not exit_list(6) Then
+            If Not exist_list(6) Then
                 err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), FirstNodeOrMe(sokuryo_xml_tags(6))))
             End If
-            If Not exit_list(7) Then
+            If Not exist_list(7) Then
                 err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), FirstNodeOrMe(sokuryo_xml_tags(7))))
             End If
-            If Not exit_list(8) Then
+            If Not exist_list(8) Then
                 err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), FirstNodeOrMe(sokuryo_xml_tags(8))))
             End If
-            If Not exit_list(9) Then
+            If Not exist_list(9) Then
                 err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(CExternalMessage.MCode.MCode391), FirstNodeOrMe(sokuryo_xml_tags(9))))
             End If
         End If
@@ -363,9 +363,9 @@ Partial Public Class CTargetNode
             ' The base folder is two levels up from the target XML file. For example,
             ' C:\d\MEET\INDEX.XML gives C:\d, then argument 1 is appended with "/" turned into
             ' "\".
-            Dim target_baseforder As String = IO.Directory.GetParent(TargetNodeManager.TargetXmlFilename).Parent.FullName
-            target_baseforder = target_baseforder & "\" & tag_bf.Replace("/", "\")
-            Dim target_file_fullname As String = target_baseforder & "\" & value
+            Dim target_basefolder As String = IO.Directory.GetParent(TargetNodeManager.TargetXmlFilename).Parent.FullName
+            target_basefolder = target_basefolder & "\" & tag_bf.Replace("/", "\")
+            Dim target_file_fullname As String = target_basefolder & "\" & value
 
             CLog.WriteLine(CLog.Level.Debug, "target_file_fullname=" & target_file_fullname)
 
@@ -381,7 +381,7 @@ Partial Public Class CTargetNode
             If UCase(IO.Path.GetExtension(m_Value)) = ".XML" Then
                 ' This runs whenever the extension is .XML, whether or not the existence check
                 ' above passed.
-                CheckExistXmlMain(err_file_info, target_baseforder, m_Value)
+                CheckExistXmlMain(err_file_info, target_basefolder, m_Value)
             End If
 
         Catch ex As Exception

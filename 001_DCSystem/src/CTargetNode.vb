@@ -385,9 +385,9 @@ Partial Public Class CTargetNode
     Public Function SpecialCheck(ByVal rule_node As Xml.XmlNode, ByVal special_check_value As String, ByVal err_file_info As CErrFileInfo,
                                  Optional no_arg_parse As Boolean = False) As Boolean
 
-        Dim SEPARATER As String = "@@"
+        Dim SEPARATOR As String = "@@"
 
-        Dim func_parts As String() = Split(special_check_value, SEPARATER)
+        Dim func_parts As String() = Split(special_check_value, SEPARATOR)
         Dim check_func As String
         For Each check_func In func_parts
             ' The check functions read their arguments from m_CurrentCheckFunc, so it must be set

@@ -289,9 +289,9 @@ Public Class CXmlTreeBuilder
                 error_item.Text = xml_info.Value
                 Dim check_title As String = xml_info.Child.Value
                 If Not String.IsNullOrEmpty(check_title) Then
-                    Dim search_ressult_filepath As String = ""
-                    If dic_image_file.TryGetValue(UCase(check_title), search_ressult_filepath) Then
-                        error_item.Fullpath = search_ressult_filepath
+                    Dim search_result_filepath As String = ""
+                    If dic_image_file.TryGetValue(UCase(check_title), search_result_filepath) Then
+                        error_item.Fullpath = search_result_filepath
                         ' Without this, the sub-item colour and font are ignored in favour of the
                         ' row style.
                         error_item.UseItemStyleForSubItems = False
