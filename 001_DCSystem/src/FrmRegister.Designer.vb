@@ -38,10 +38,10 @@ Partial Class FrmRegister
         Me.txtStorageTerm = New System.Windows.Forms.TextBox
         Me.lblDivisionTitle = New System.Windows.Forms.Label
         Me.cmbDivision = New System.Windows.Forms.ComboBox
-        Me.lblResistrantNameTitle = New System.Windows.Forms.Label
-        Me.txtResistrantName = New System.Windows.Forms.TextBox
-        Me.lblResistrantEMailTitle = New System.Windows.Forms.Label
-        Me.txtResistrantEMail = New System.Windows.Forms.TextBox
+        Me.lblRegistrantNameTitle = New System.Windows.Forms.Label
+        Me.txtRegistrantName = New System.Windows.Forms.TextBox
+        Me.lblRegistrantEMailTitle = New System.Windows.Forms.Label
+        Me.txtRegistrantEMail = New System.Windows.Forms.TextBox
         Me.lblRemarkTitle = New System.Windows.Forms.Label
         Me.txtRemark = New System.Windows.Forms.TextBox
         Me.grpStart = New System.Windows.Forms.GroupBox
@@ -187,37 +187,37 @@ Partial Class FrmRegister
         Me.cmbDivision.Size = New System.Drawing.Size(330, 20)
         Me.cmbDivision.TabIndex = 15
         '
-        'lblResistrantNameTitle
+        'lblRegistrantNameTitle
         '
-        Me.lblResistrantNameTitle.AutoSize = True
-        Me.lblResistrantNameTitle.Location = New System.Drawing.Point(12, 223)
-        Me.lblResistrantNameTitle.Name = "lblResistrantNameTitle"
-        Me.lblResistrantNameTitle.Size = New System.Drawing.Size(100, 12)
-        Me.lblResistrantNameTitle.TabIndex = 16
-        Me.lblResistrantNameTitle.Text = "登録者名"
+        Me.lblRegistrantNameTitle.AutoSize = True
+        Me.lblRegistrantNameTitle.Location = New System.Drawing.Point(12, 223)
+        Me.lblRegistrantNameTitle.Name = "lblRegistrantNameTitle"
+        Me.lblRegistrantNameTitle.Size = New System.Drawing.Size(100, 12)
+        Me.lblRegistrantNameTitle.TabIndex = 16
+        Me.lblRegistrantNameTitle.Text = "登録者名"
         '
-        'txtResistrantName
+        'txtRegistrantName
         '
-        Me.txtResistrantName.Location = New System.Drawing.Point(130, 220)
-        Me.txtResistrantName.Name = "txtResistrantName"
-        Me.txtResistrantName.Size = New System.Drawing.Size(330, 19)
-        Me.txtResistrantName.TabIndex = 17
+        Me.txtRegistrantName.Location = New System.Drawing.Point(130, 220)
+        Me.txtRegistrantName.Name = "txtRegistrantName"
+        Me.txtRegistrantName.Size = New System.Drawing.Size(330, 19)
+        Me.txtRegistrantName.TabIndex = 17
         '
-        'lblResistrantEMailTitle
+        'lblRegistrantEMailTitle
         '
-        Me.lblResistrantEMailTitle.AutoSize = True
-        Me.lblResistrantEMailTitle.Location = New System.Drawing.Point(12, 249)
-        Me.lblResistrantEMailTitle.Name = "lblResistrantEMailTitle"
-        Me.lblResistrantEMailTitle.Size = New System.Drawing.Size(100, 12)
-        Me.lblResistrantEMailTitle.TabIndex = 18
-        Me.lblResistrantEMailTitle.Text = "メールアドレス"
+        Me.lblRegistrantEMailTitle.AutoSize = True
+        Me.lblRegistrantEMailTitle.Location = New System.Drawing.Point(12, 249)
+        Me.lblRegistrantEMailTitle.Name = "lblRegistrantEMailTitle"
+        Me.lblRegistrantEMailTitle.Size = New System.Drawing.Size(100, 12)
+        Me.lblRegistrantEMailTitle.TabIndex = 18
+        Me.lblRegistrantEMailTitle.Text = "メールアドレス"
         '
-        'txtResistrantEMail
+        'txtRegistrantEMail
         '
-        Me.txtResistrantEMail.Location = New System.Drawing.Point(130, 246)
-        Me.txtResistrantEMail.Name = "txtResistrantEMail"
-        Me.txtResistrantEMail.Size = New System.Drawing.Size(330, 19)
-        Me.txtResistrantEMail.TabIndex = 19
+        Me.txtRegistrantEMail.Location = New System.Drawing.Point(130, 246)
+        Me.txtRegistrantEMail.Name = "txtRegistrantEMail"
+        Me.txtRegistrantEMail.Size = New System.Drawing.Size(330, 19)
+        Me.txtRegistrantEMail.TabIndex = 19
         '
         'lblRemarkTitle
         '
@@ -336,10 +336,10 @@ Partial Class FrmRegister
         Me.Controls.Add(Me.txtStorageTerm)
         Me.Controls.Add(Me.lblDivisionTitle)
         Me.Controls.Add(Me.cmbDivision)
-        Me.Controls.Add(Me.lblResistrantNameTitle)
-        Me.Controls.Add(Me.txtResistrantName)
-        Me.Controls.Add(Me.lblResistrantEMailTitle)
-        Me.Controls.Add(Me.txtResistrantEMail)
+        Me.Controls.Add(Me.lblRegistrantNameTitle)
+        Me.Controls.Add(Me.txtRegistrantName)
+        Me.Controls.Add(Me.lblRegistrantEMailTitle)
+        Me.Controls.Add(Me.txtRegistrantEMail)
         Me.Controls.Add(Me.lblRemarkTitle)
         Me.Controls.Add(Me.txtRemark)
         Me.Controls.Add(Me.grpStart)
@@ -376,10 +376,10 @@ Partial Class FrmRegister
     Friend WithEvents txtStorageTerm As System.Windows.Forms.TextBox
     Friend WithEvents lblDivisionTitle As System.Windows.Forms.Label
     Friend WithEvents cmbDivision As System.Windows.Forms.ComboBox
-    Friend WithEvents lblResistrantNameTitle As System.Windows.Forms.Label
-    Friend WithEvents txtResistrantName As System.Windows.Forms.TextBox
-    Friend WithEvents lblResistrantEMailTitle As System.Windows.Forms.Label
-    Friend WithEvents txtResistrantEMail As System.Windows.Forms.TextBox
+    Friend WithEvents lblRegistrantNameTitle As System.Windows.Forms.Label
+    Friend WithEvents txtRegistrantName As System.Windows.Forms.TextBox
+    Friend WithEvents lblRegistrantEMailTitle As System.Windows.Forms.Label
+    Friend WithEvents txtRegistrantEMail As System.Windows.Forms.TextBox
     Friend WithEvents lblRemarkTitle As System.Windows.Forms.Label
     Friend WithEvents txtRemark As System.Windows.Forms.TextBox
     Friend WithEvents grpStart As System.Windows.Forms.GroupBox

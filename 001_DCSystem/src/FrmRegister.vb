@@ -14,8 +14,8 @@ Public Class FrmRegister
     Private Const MAX_STORAGE_PLACE As Integer = 100
     Private Const MAX_STORAGE_MANAGEPOST As Integer = 50
     Private Const MAX_STORAGE_MANAGER As Integer = 50
-    Private Const MAX_RESISTRANT_NAME As Integer = 50
-    Private Const MAX_RESISTRANT_MAILADDRESS As Integer = 100
+    Private Const MAX_REGISTRANT_NAME As Integer = 50
+    Private Const MAX_REGISTRANT_MAILADDRESS As Integer = 100
     Private Const MAX_REMARK As Integer = 200
 
     ''' <summary>エントリーメディア管理情報</summary>
@@ -60,8 +60,8 @@ Public Class FrmRegister
         txtStorageMPost.Text = m_Info.StorageMPost
         txtStorageManager.Text = m_Info.StorageManager
         txtStorageTerm.Text = m_Info.StorageTerm
-        txtResistrantName.Text = m_Info.ResistrantName
-        txtResistrantEMail.Text = m_Info.ResistrantEMail
+        txtRegistrantName.Text = m_Info.ResistrantName
+        txtRegistrantEMail.Text = m_Info.ResistrantEMail
         txtRemark.Text = m_Info.Remark
 
         ' 部所一覧（案件番号の部所コードのものを選択）
@@ -94,8 +94,8 @@ Public Class FrmRegister
         m_Info.StorageMPost = txtStorageMPost.Text
         m_Info.StorageManager = txtStorageManager.Text
         m_Info.StorageTerm = txtStorageTerm.Text
-        m_Info.ResistrantName = txtResistrantName.Text
-        m_Info.ResistrantEMail = txtResistrantEMail.Text
+        m_Info.ResistrantName = txtRegistrantName.Text
+        m_Info.ResistrantEMail = txtRegistrantEMail.Text
         m_Info.Remark = txtRemark.Text
         If cmbDivision.SelectedItem IsNot Nothing Then
             m_Info.DivisionInfo = CType(cmbDivision.SelectedItem, CMediaManageInfo.CDivisionInfo)
@@ -130,8 +130,8 @@ Public Class FrmRegister
         If msg = "" AndAlso Not m_Info.CheckStorageTerm(m_Info.StorageTerm) Then
             msg = "「" & lblStorageTermTitle.Text & "」は1～99の半角数字で入力してください。"
         End If
-        CheckField(lblResistrantNameTitle.Text, m_Info.ResistrantName, True, MAX_RESISTRANT_NAME, msg)
-        CheckField(lblResistrantEMailTitle.Text, m_Info.ResistrantEMail, True, MAX_RESISTRANT_MAILADDRESS, msg)
+        CheckField(lblRegistrantNameTitle.Text, m_Info.ResistrantName, True, MAX_REGISTRANT_NAME, msg)
+        CheckField(lblRegistrantEMailTitle.Text, m_Info.ResistrantEMail, True, MAX_REGISTRANT_MAILADDRESS, msg)
         CheckField(lblRemarkTitle.Text, m_Info.Remark, False, MAX_REMARK, msg)
         Return msg
     End Function
