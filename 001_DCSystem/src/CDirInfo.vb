@@ -113,7 +113,7 @@ Public Class CDirInfo
         End If
         FullName = Path
         ' ワイルドカードの場所を記録するスタック
-        Dim remove_stack As New Stack(Of List(Of CEntryInfo))
+        Dim expanded_stack As New Stack(Of List(Of CEntryInfo))
         Dim index_stack As New Stack(Of Integer)
         Dim i As Integer = 0
         ' 子ノードのパスを設定する
@@ -137,7 +137,7 @@ Public Class CDirInfo
                         expand_entry.SetPath(Path)
                         entries.Add(expand_entry)
                     Next
-                    remove_stack.Push(entries)
+                    expanded_stack.Push(entries)
                     index_stack.Push(i)
                 End If
             Else
@@ -152,7 +152,7 @@ Public Class CDirInfo
         For Each index As Integer In index_stack
             ' ワイルドカードを含んでいた場所に展開したファイルを登録する
             Children.RemoveAt(index)
-            Children.InsertRange(index, remove_stack.Pop)
+            Children.InsertRange(index, expanded_stack.Pop)
         Next
         Return True
     End Function

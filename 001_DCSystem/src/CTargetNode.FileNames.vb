@@ -100,27 +100,27 @@ Partial Public Class CTargetNode
         Try
             Dim selflayer_name_arg = m_CurrentCheckFunc.ArgTagNameList(0)
             Dim selflayer_name_list = m_CurrentCheckFunc.GetRefNodeList(selflayer_name_arg)
-            Dim temp_arg = m_CurrentCheckFunc.ArgTagNameList(1)
-            Dim temp_node_list = m_CurrentCheckFunc.GetRefNodeList(temp_arg)
+            Dim kind_date_arg = m_CurrentCheckFunc.ArgTagNameList(1)
+            Dim kind_date_node_list = m_CurrentCheckFunc.GetRefNodeList(kind_date_arg)
             ' Only Nothing skips the check; an empty name is still validated and fails the
             ' pattern.
             If selflayer_name_list(0).Value Is Nothing Then
                 Return True
             End If
 
-            Dim denshatsuban = ""
-            If temp_node_list.Count > 0 Then
-                If temp_node_list(0).Value.Length >= 2 Then
-                    denshatsuban = temp_node_list(0).Value.Substring(0, 2)
+            Dim kind_str = ""
+            If kind_date_node_list.Count > 0 Then
+                If kind_date_node_list(0).Value.Length >= 2 Then
+                    kind_str = kind_date_node_list(0).Value.Substring(0, 2)
                 End If
-                If temp_node_list(0).Value.Length >= 8 Then
-                    Dim consultant_code = temp_node_list(0).Value.Substring(2, 6)
+                If kind_date_node_list(0).Value.Length >= 8 Then
+                    Dim consultant_code = kind_date_node_list(0).Value.Substring(2, 6)
                 End If
             End If
 
             Dim newlayer_name = selflayer_name_list(0).Value
             Dim user_definition = ""
-            Select Case denshatsuban
+            Select Case kind_str
                 Case "土木", "機械"
                     ' Accepts S, D, C or M, a hyphen and exactly three uppercase letters,
                     ' optionally followed by a hyphen and 1 to 4 uppercase letters or digits, then

@@ -204,14 +204,14 @@ Partial Public Class CTargetNode
       Return ret
     End If
 
-    Dim relativePath As String = Nothing
+    Dim folderName As String = Nothing
     ' On an exception ret stays False and only a log entry is written.
     Try
       ' This value is passed as the folderName argument, and tag_name2 is passed as the relative
       ' path. For "NS\KEIKAKU" the folder searched for is "KEIKAKU".
-      relativePath = GetFolderName(displayFolderName)
+      folderName = GetFolderName(displayFolderName)
       ' A third argument equal to "1" turns on the upper-case half-width name check.
-      ret = CheckExistFolderMain(err_file_info, displayFolderName, relativePath, tag_name2, tag_name3 = "1")
+      ret = CheckExistFolderMain(err_file_info, displayFolderName, folderName, tag_name2, tag_name3 = "1")
     Catch ex As Exception
       Call CLog.WriteLine(CLog.Level.Err, ex.Message)
     End Try
@@ -248,14 +248,14 @@ Partial Public Class CTargetNode
       Return True
     End If
 
-    Dim relativePath As String = Nothing
+    Dim folderName As String = Nothing
 
     Try
-      relativePath = GetFolderName(displayFolderName)
+      folderName = GetFolderName(displayFolderName)
       ' The searched path is the second argument plus the first value of the third argument's
       ' list, for example "NS" & "\" & "KEIKAKU" gives "NS\KEIKAKU". A fourth argument equal to
       ' "1" turns on the name check.
-      ret = CheckExistFolderMain(err_file_info, displayFolderName, relativePath, tag_name2 & "\" & ref_node_list2(0).Value, tag_name4 = "1")
+      ret = CheckExistFolderMain(err_file_info, displayFolderName, folderName, tag_name2 & "\" & ref_node_list2(0).Value, tag_name4 = "1")
     Catch ex As Exception
       Call CLog.WriteLine(CLog.Level.Err, ex.Message)
     End Try

@@ -316,10 +316,8 @@ Partial Public Class CTargetNode
             Dim chkRefNodeList As List(Of CTargetNode) = m_CurrentCheckFunc.GetRefNodeList(checkKey)
             Dim PCCKey As String = m_CurrentCheckFunc.ArgTagNameList(1) 'Survey/工事画面/PCC工種分類b
             Dim PCCNodeList As List(Of CTargetNode) = m_CurrentCheckFunc.GetRefNodeList(PCCKey)
-            ' This flag is True when a child value exists, not when it is missing. The same holds
-            ' for PCC_unexists.
-            Dim LorPCC_unexists As Boolean = False
-            Dim PCC_unexists As Boolean = False
+            Dim LorPCC_exists As Boolean = False
+            Dim PCC_exists As Boolean = False
             If chkRefNodeList.Count <> 0 Then '値リストが存在しない場合実施しない
                 Dim LorPCC_targNode As CTargetNode = chkRefNodeList(0)
                 '値リストの中に１つでも値があればTrue
@@ -327,7 +325,7 @@ Partial Public Class CTargetNode
                     ' Only Nothing counts as absent, so an empty string is treated as a value.
                     If Not IsNothing(ccd.Value) Then
                         'ひとつでも存在したらTrue
-                        LorPCC_unexists = True
+                        LorPCC_exists = True
                         Exit For
                     End If
                 Next
@@ -337,14 +335,14 @@ Partial Public Class CTargetNode
                 For Each ccd As CTargetNode In PCC_targNode.Children
                     If Not IsNothing(ccd.Value) Then
                         'ひとつでも存在したらTrue
-                        PCC_unexists = True
+                        PCC_exists = True
                         Exit For
                     End If
                 Next
             End If
 
             '両方に値が存在する場合エラー
-            If LorPCC_unexists And PCC_unexists Then
+            If LorPCC_exists And PCC_exists Then
                 err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.ERR_工種分類が空である)), Me))
             End If
 

@@ -266,7 +266,7 @@ Public Class CTargetNodeManager
     ''' </summary>
     Public Function TraverseXml(target_xml_reader As XmlReader, err_file_info As CErrFileInfo) As Boolean
         Dim node_stack As New CNodeStack
-        Dim node_stack2 = New Stack(Of CTargetNode)   ' CTargetNodeを管理するスタック
+        Dim target_node_stack = New Stack(Of CTargetNode)   ' CTargetNodeを管理するスタック
         Dim element_index As Integer = 0
         Dim added_node As CTargetNode = Nothing   ' 末尾に追加されたnode
         Dim list_number As Integer = 0
@@ -310,11 +310,11 @@ Public Class CTargetNodeManager
                             ' root is 0, the attributes are 1 and 2, and the next element is
                             ' 3.
                             element_index += 1
-                            If node_stack2.Count > 0 Then
-                                added_node.Parent = node_stack2.Peek
+                            If target_node_stack.Count > 0 Then
+                                added_node.Parent = target_node_stack.Peek
                                 added_node.Parent.Children.Add(added_node)
                             End If
-                            node_stack2.Push(added_node)
+                            target_node_stack.Push(added_node)
                             If .MoveToFirstAttribute() Then
                                 Dim value_xml_reader As XmlReader = target_xml_reader
                                 Do
@@ -335,7 +335,7 @@ Public Class CTargetNodeManager
                                 ' A self-closing element produces no EndElement, so both
                                 ' stacks are popped here to keep paths and parents correct.
                                 node_stack.Pop()
-                                node_stack2.Pop()
+                                target_node_stack.Pop()
                             End If
 
                         Case XmlNodeType.Text
@@ -343,7 +343,7 @@ Public Class CTargetNodeManager
                             SetValueByText(target_xml_reader.Value, line_info)
                         Case XmlNodeType.EndElement
                             node_stack.Pop()
-                            node_stack2.Pop()
+                            target_node_stack.Pop()
                     End Select
                 End While
             End With

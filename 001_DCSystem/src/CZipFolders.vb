@@ -82,10 +82,10 @@ Public Class CZipFolders
     ''' コンストラクタ
     ''' </summary>
     Public Sub New()
-        Dim s1 As String = ""
-        Dim s2 As String = ""
+        Dim work_name As String = ""
+        Dim harbor_name As String = ""
 
-        DorviRel.CDeliveryInfo.GetLabelInfo(s1, s2, m_ItemNo, "")
+        DorviRel.CDeliveryInfo.GetLabelInfo(work_name, harbor_name, m_ItemNo, "")
         ' Without an item number m_Folders stays Nothing, so Count and the indexer need ItemNo
         ' checked first.
         If m_ItemNo <> "" Then
