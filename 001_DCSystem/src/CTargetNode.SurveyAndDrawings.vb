@@ -626,14 +626,14 @@ Partial Public Class CTargetNode
 
             Dim filepath As String = TargetNodeManager.TargetXmlFilename
             Dim parent_dirname As String = IO.Path.GetDirectoryName(filepath)
-            Dim setposition_dirname As String = ""
+            Dim setposition_filepath As String = ""
 
             ' The file is looked for next to the target XML. When the first MANUAL_NAME node has a
             ' value, it is looked for in that subfolder instead.
             If manual_xml_nodes.Count = 0 OrElse String.IsNullOrEmpty(manual_xml_nodes(0).Value) Then
-                setposition_dirname = parent_dirname & "\" & m_Value
+                setposition_filepath = parent_dirname & "\" & m_Value
             Else
-                setposition_dirname = parent_dirname & "\" & manual_xml_nodes(0).Value & "\" & m_Value
+                setposition_filepath = parent_dirname & "\" & manual_xml_nodes(0).Value & "\" & m_Value
             End If
 
             ' The name of the folder holding the target XML is used only in messages.
@@ -642,21 +642,21 @@ Partial Public Class CTargetNode
             ' Select Case follows Option Compare Text, so ".p21" and ".P21" take the same branch.
             Select Case file_extension
                 Case ".P21"
-                    If IO.File.Exists(setposition_dirname) Then
+                    If IO.File.Exists(setposition_filepath) Then
                         '対象ファイルが存在する
-                        Dim PassingFileNames As List(Of String) = New List(Of String)
+                        Dim progress_div_values As List(Of String) = New List(Of String)
                         If progress_div_xml_nodes.Count > 0 Then
                             For i As Integer = 0 To progress_div_xml_nodes.Count - 1
-                                PassingFileNames.Add(progress_div_xml_nodes(i).Value)
+                                progress_div_values.Add(progress_div_xml_nodes(i).Value)
                             Next
                         End If
                         ' List.Contains does not follow Option Compare Text, so origin-division
                         ' values are matched case-sensitively. P21 content is checked only when
                         ' the origin division is not among the progress-division values and the
                         ' SCHEMA check is selected.
-                        If PassingFileNames.Contains(tag_value_origin_div) = False AndAlso CCheckItemManager.SelectedMap(CCheckItemManager.ItemKind.SCHEMA) Then
+                        If progress_div_values.Contains(tag_value_origin_div) = False AndAlso CCheckItemManager.SelectedMap(CCheckItemManager.ItemKind.SCHEMA) Then
                             'P21ファイルのチェック
-                            CheckP21File(err_file_info, file_name, setposition_dirname, set_standard, base_name_3_4th)
+                            CheckP21File(err_file_info, file_name, setposition_filepath, set_standard, base_name_3_4th)
                         End If
                     Else
                         If CCheckItemManager.SelectedMap(CCheckItemManager.ItemKind.FILE_EXIST) Then
@@ -671,13 +671,13 @@ Partial Public Class CTargetNode
 
                             'エラーを出力
                             err_file_info.AddMessage(New CErrNodeMsg(
-                                                                            String.Format(CExternalMessage.Msg(FILE_NOT_EXIST_ERR_CODE), base_name, setposition_dirname),
+                                                                            String.Format(CExternalMessage.Msg(FILE_NOT_EXIST_ERR_CODE), base_name, setposition_filepath),
                                                                             Me))
 
                         End If
                     End If
                 Case ".P2Z"
-                    If IO.File.Exists(setposition_dirname) Then
+                    If IO.File.Exists(setposition_filepath) Then
                         '対象ファイルが存在する
 
                         '対象ファイルの有無を確認する
@@ -688,7 +688,7 @@ Partial Public Class CTargetNode
                         Dim unzip_dir As String = ""
                         ' The temporary archive name keeps the file name and swaps the extension.
                         ' For example, "001D0PLZ.P2Z" becomes "001D0PLZ.zip".
-                        Dim p2z_file_name As String = Path.GetFileName(Path.ChangeExtension(setposition_dirname, "zip"))
+                        Dim p2z_file_name As String = Path.GetFileName(Path.ChangeExtension(setposition_filepath, "zip"))
                         Try
                             m_Unzip = New CUnZipfile()
                             unzip_file = m_Unzip(p2z_file_name)
@@ -705,7 +705,7 @@ Partial Public Class CTargetNode
                             End If
                             ' The archive is copied to the temporary name, so the delivered file
                             ' itself is never unpacked or deleted.
-                            m_Unzip.Copyfile(setposition_dirname, unzip_file)
+                            m_Unzip.Copyfile(setposition_filepath, unzip_file)
                             If m_Unzip.CheckUnZip(unzip_file, unzip_dir) = False Then
                                 '「ファイルの解凍に失敗しました。(ファイル名):{0}」
                                 Const FILE_ERR_CODE As CExternalMessage.MCode = CExternalMessage.MCode.MCode316
@@ -715,7 +715,7 @@ Partial Public Class CTargetNode
                                 '<comment-end>
                                 '******************************************
                                 'エラーを出力
-                                err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(FILE_ERR_CODE), setposition_dirname),
+                                err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(FILE_ERR_CODE), setposition_filepath),
                                                                          Me))
                                 If Directory.Exists(unzip_dir) Then
                                     m_Unzip.DeleteFolder(unzip_dir)
@@ -732,7 +732,7 @@ Partial Public Class CTargetNode
                             ' An archive that unpacks to no files is reported as missing content.
                             If m_Unzip.FileCount = 0 Then
                                 'ファイルが存在しない場合
-                                err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(FILE_NOT_EXIST_ERR_CODE), setposition_dirname), Me))
+                                err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(FILE_NOT_EXIST_ERR_CODE), setposition_filepath), Me))
                             Else
                                 Dim unzip_files As String() = m_Unzip.Getfiles(unzip_dir)
                                 For i As Integer = 0 To unzip_files.Length - 1
@@ -740,14 +740,14 @@ Partial Public Class CTargetNode
                                     ' Only .P21 entries are checked, compared in upper case. Other
                                     ' files in the archive are ignored.
                                     If Path.GetExtension(unzip_files(i)).ToUpper = ".P21" AndAlso IO.File.Exists(unzip_files(i)) Then
-                                        Dim PassingFileNames2 As List(Of String) = New List(Of String)
+                                        Dim progress_div_values2 As List(Of String) = New List(Of String)
                                         If progress_div_xml_nodes.Count > 0 Then
                                             For j As Integer = 0 To progress_div_xml_nodes.Count - 1
-                                                PassingFileNames2.Add(progress_div_xml_nodes(j).Value)
+                                                progress_div_values2.Add(progress_div_xml_nodes(j).Value)
                                             Next
                                         End If
 
-                                        If PassingFileNames2.Contains(tag_value_origin_div) = False AndAlso CCheckItemManager.SelectedMap(CCheckItemManager.ItemKind.SCHEMA) Then
+                                        If progress_div_values2.Contains(tag_value_origin_div) = False AndAlso CCheckItemManager.SelectedMap(CCheckItemManager.ItemKind.SCHEMA) Then
                                             'P21ファイルのチェック
                                             CheckP21File(err_file_info, unzip_file_name, unzip_files(i), set_standard, base_name_3_4th)
                                         End If
@@ -782,7 +782,7 @@ Partial Public Class CTargetNode
 
                             'エラーを出力
                             err_file_info.AddMessage(New CErrNodeMsg(
-                                                                            String.Format(CExternalMessage.Msg(FILE_NOT_EXIST_ERR_CODE), base_name, setposition_dirname),
+                                                                            String.Format(CExternalMessage.Msg(FILE_NOT_EXIST_ERR_CODE), base_name, setposition_filepath),
                                                                             Me))
                         End If
 
@@ -790,7 +790,7 @@ Partial Public Class CTargetNode
                 Case Else
                     ' Other extensions get only an existence check, and the message shows the tag
                     ' value instead of the full path.
-                    If (CCheckItemManager.SelectedMap(CCheckItemManager.ItemKind.FILE_EXIST)) AndAlso Not IO.File.Exists(setposition_dirname) Then
+                    If (CCheckItemManager.SelectedMap(CCheckItemManager.ItemKind.FILE_EXIST)) AndAlso Not IO.File.Exists(setposition_filepath) Then
                         '対象ファイルが存在しない場合
                         '===================================================================================
                         '<comment-begin>
