@@ -57,7 +57,6 @@ Public Class CEntryTreeNode
 
         ' If no sibling is an XML entry, the search repeats one level up. A top-level entry
         ' returns Nothing.
-        tree_node = Parent
-        Return tree_node.GetAncestorXmlNode
+        Return Parent.GetAncestorXmlNode
     End Function
 End Class

@@ -310,12 +310,9 @@ Public Class CRuleManager
         '必須チェック
         Dim required_attr As XmlAttribute = Nothing
         If rule_node.NodeType = XmlNodeType.Element Then
-            required_attr = CType(rule_node.Attributes.ItemOf("Required"), XmlAttribute)
+            required_attr = rule_node.Attributes.ItemOf("Required")
             If required_attr Is Nothing = False AndAlso UCase(required_attr.InnerText) = "TRUE" Then
                 ' 必須項目が見つかった
-                Dim rule_name As String = rule_node.Name
-                Dim rule_val As String = rule_node.Value
-                Dim rule_text As String = rule_node.InnerText
 
                 ' チェック対象XMLに必須項目があるかチェックする。XMLNodeにVALUE値は存在しないので除外
                 Dim check_xpath As String = "//" + rule_node.Name

@@ -161,7 +161,6 @@ Partial Public Class CTargetNode
 		End If
 
 		Try
-            Dim name As String = m_Name    '本ノードの名称
             Dim value As String = m_Value  '本ノードの値(ファイル名)
             ' An empty file name is not an error here.
             If String.IsNullOrEmpty(value) Then
@@ -331,8 +330,6 @@ Partial Public Class CTargetNode
 		CLog.WriteLine(CLog.Level.DEBUG, "start")
 
 		Try
-			Dim name As String = m_Name
-			Dim value As String = m_Value
             Dim arg_tag As String = m_CurrentCheckFunc.ArgTagNameList.Item(0)
             Dim ref_node_list As List(Of CTargetNode) = m_CurrentCheckFunc.GetRefNodeList(arg_tag)
             Dim root_list As New List(Of String)
@@ -495,7 +492,6 @@ Partial Public Class CTargetNode
 		End If
 
 		Try
-            Dim name As String = m_Name	 '本ノードの名称
             Dim value As String = m_Value  '本ノードの値(ファイル名)
             If String.IsNullOrEmpty(value) Then
 				Return True
@@ -551,7 +547,6 @@ Partial Public Class CTargetNode
 	''' <remarks></remarks>
 	Private Function CheckOthrsOrgFilenameMain(ByVal err_file_info As CErrFileInfo) As Boolean
 
-		Dim name As String = Me.m_Name						'本ノードの値を指定する要素名(ファイル名のグループにおけるファイル区分)
 		Dim value As String = Me.m_Value					 '本ノードの値(ファイル名)
 
 		'========================================================================
@@ -726,7 +721,6 @@ Partial Public Class CTargetNode
 
 		CLog.WriteLine(CLog.Level.DEBUG, "start")
 
-		Dim name As String = Me.m_Name							'本ノードの値を指定する要素名(ファイル名のグループにおけるファイル区分)
 		Dim value As String = Me.m_Value						'本ノードの値(ファイル名)
 		Dim arg1 As String = Me.m_CurrentCheckFunc.ArgTagNameList.Item(0)  '第1引数
 

@@ -113,9 +113,6 @@ Partial Public Class CTargetNode
                 If kind_date_node_list(0).Value.Length >= 2 Then
                     kind_str = kind_date_node_list(0).Value.Substring(0, 2)
                 End If
-                If kind_date_node_list(0).Value.Length >= 8 Then
-                    Dim consultant_code = kind_date_node_list(0).Value.Substring(2, 6)
-                End If
             End If
 
             Dim newlayer_name = selflayer_name_list(0).Value
@@ -319,8 +316,7 @@ Partial Public Class CTargetNode
 #Region "チェック：存在［必須］"
     Public Function CheckRequired(err_file_info As CErrFileInfo) As Boolean
         CLog.WriteLine(CLog.Level.Trace, "start")
-        Dim result As Boolean = True
-        Return result
+        Return True
     End Function
 #End Region
 

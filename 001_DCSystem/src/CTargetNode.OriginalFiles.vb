@@ -111,8 +111,7 @@ Partial Public Class CTargetNode
             Return True
         End If
         Try
-            ' チェック対象のノードname,valueを取得
-            Dim name = Me.m_Name
+            ' チェック対象のノードのvalueを取得
             Dim value = Me.m_Value
             If String.IsNullOrEmpty(value) Then
                 Return True
@@ -173,8 +172,7 @@ Partial Public Class CTargetNode
             Return True
         End If
         Try
-            ' チェック対象のノードname,valueを取得
-            Dim name = Me.m_Name
+            ' チェック対象のノードのvalueを取得
             Dim value = Me.m_Value
             If String.IsNullOrEmpty(value) Then
                 Return True
@@ -214,8 +212,7 @@ Partial Public Class CTargetNode
     Public Function CheckRastaFileCount(ByVal err_file_info As CErrFileInfo) As Boolean
         CLog.WriteLine(CLog.Level.DEBUG, "start")
         Try
-            ' チェック対象のノードname,valueを取得
-            Dim name = Me.m_Name
+            ' チェック対象のノードのvalueを取得
             Dim value = Me.m_Value
 
             Dim arg_tag_name_list_count As Integer = m_CurrentCheckFunc.ArgTagNameList.Count
@@ -282,8 +279,7 @@ Partial Public Class CTargetNode
             Return True
         End If
         Try
-            ' チェック対象のノードname,valueを取得
-            Dim name = Me.m_Name
+            ' チェック対象のノードのvalueを取得
             Dim value = Me.m_Value
             If String.IsNullOrEmpty(value) Then
                 Return True
@@ -366,8 +362,7 @@ Partial Public Class CTargetNode
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Function CheckSurveyOrgFilenameMain(ByVal err_file_info As CErrFileInfo) As Boolean
-        ' チェック対象のノードname,valueを取得
-        Dim name = Me.m_Name
+        ' チェック対象のノードのvalueを取得
         Dim value = Me.m_Value
 
         ' チェック対象のノードに対応するXML上のタグ名、親タグに対応するXML上のタグ名を取得

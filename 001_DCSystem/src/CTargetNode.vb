@@ -362,10 +362,9 @@ Partial Public Class CTargetNode
                 ' slashes, so an XML under FinalSourceFolderPath\DRAWING reports "DRAWING".
                 Dim parent_path As String = IO.Path.GetDirectoryName(TargetNodeManager.TargetXmlFilename)
                 Dim parent_folder_narrow_relative As String = parent_path.Replace(CEnv.FinalSourceFolderPath & "\", "")
-                Dim value_narrow As String = m_Value
-                If IO.File.Exists(parent_path & "\" & value_narrow) Then
+                If IO.File.Exists(parent_path & "\" & m_Value) Then
                 Else
-                    err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.E0073), parent_folder_narrow_relative.Replace("\", "/"), value_narrow), {Me}))
+                    err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.E0073), parent_folder_narrow_relative.Replace("\", "/"), m_Value), {Me}))
                 End If
             End If
         End If
@@ -529,10 +528,9 @@ Partial Public Class CTargetNode
         Try
             Dim tag_name As String = m_CurrentCheckFunc.ArgTagNameList(0)
             Dim ref_node_list As List(Of CTargetNode) = m_CurrentCheckFunc.GetRefNodeList(tag_name)
-            Dim folder_arg As String = m_CurrentCheckFunc.ArgTagNameList(1)
+            Dim folder_name As String = m_CurrentCheckFunc.ArgTagNameList(1)
             Dim required_arg As String = m_CurrentCheckFunc.ArgTagNameList(2)
             Dim ref_node As CTargetNode = ref_node_list(0)
-            Dim folder_name As String = folder_arg
             CEnv.ICON_BIMCIM.Add(folder_name, ref_node.Value)
 
             If Not CCheckFolderManager.GetCheckFolderInfo(folder_name).Checked Then
@@ -622,9 +620,8 @@ Partial Public Class CTargetNode
             Return True
         End If
 
-        Dim type_key_arg As String = m_CurrentCheckFunc.ArgTagNameList(0)
+        Dim type_key As String = m_CurrentCheckFunc.ArgTagNameList(0)
         Dim code_flag As String = m_CurrentCheckFunc.ArgTagNameList(1)
-        Dim type_key As String = type_key_arg
         Dim is_code As Boolean = True
         If code_flag = "1" Then
             is_code = False

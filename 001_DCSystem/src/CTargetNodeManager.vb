@@ -316,15 +316,13 @@ Public Class CTargetNodeManager
                             End If
                             target_node_stack.Push(added_node)
                             If .MoveToFirstAttribute() Then
-                                Dim value_xml_reader As XmlReader = target_xml_reader
                                 Do
                                     line_info = CType(target_xml_reader, IXmlLineInfo)
                                     ' An attribute's XPath is the element path plus "/name"
                                     ' without "@", so GetNodesByXpath matches it in that form.
-                                    AddChildByAttr(value_xml_reader.Name, value_xml_reader.Value, node_stack.ToString & "/" & value_xml_reader.Name, element_index, line_info)
+                                    AddChildByAttr(target_xml_reader.Name, target_xml_reader.Value, node_stack.ToString & "/" & target_xml_reader.Name, element_index, line_info)
                                     element_index += 1
-                                Loop While value_xml_reader.MoveToNextAttribute()
-                                value_xml_reader = Nothing
+                                Loop While target_xml_reader.MoveToNextAttribute()
                                 ' Returns to the element so that IsEmptyElement below reports
                                 ' the element itself, since it is False while on an attribute.
                                 .MoveToElement()
@@ -428,7 +426,6 @@ Public Class CTargetNodeManager
                 results.Add(target_node)
             End If
 
-            Dim length As Integer = target_node.AttrChildren.Count
             If target_node.AttrChildren.Count > 0 Then
                 For Each atr_check_node As CTargetNode In target_node.AttrChildren
                     If String.Compare(target_xpath, atr_check_node.XPath, True) = 0 Then
@@ -540,7 +537,6 @@ Public Class CTargetNodeManager
             End If
             For Each target_node As CTargetNode In m_TargetNodeList
                 target_node.Dump(sw)
-                Dim length As Integer = target_node.AttrChildren.Count
                 If target_node.AttrChildren.Count > 0 Then
                     For Each v As CTargetNode In target_node.AttrChildren
                         sw.Write(vbTab & "(AttrChild)")

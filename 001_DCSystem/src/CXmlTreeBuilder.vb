@@ -389,8 +389,7 @@ NEXT_PROC:
     End Function
 
     Public Function Dump() As Boolean
-        Dim return_code As Boolean = Dump("dump_XmlTreeBuilder.txt")
-        Return return_code
+        Return Dump("dump_XmlTreeBuilder.txt")
     End Function
 
     Public Function Dump(ByVal dump_filename As String) As Boolean

@@ -212,8 +212,7 @@ Public Class CZipFolders
                 Dim regularExpStr As String = "\.xml$|\.dtd$"
                 zipper.CreateZip(zipFileName, sourceDirectory, recurse, regularExpStr, Nothing)
             Else
-                Dim tmp As String = Trim(sourceDirectory)
-                zipper.CreateZip(zipFileName, tmp, recurse, "", Nothing)
+                zipper.CreateZip(zipFileName, Trim(sourceDirectory), recurse, "", Nothing)
             End If
             rc = True
         Catch ex As ZipException
@@ -253,7 +252,6 @@ Public Class CZipFolders
 
         Dim oHashCal As HashAlgorithm
         Dim aData As Byte()
-        Dim aCrc As Byte()
 
         ' FileShare.Read lets other readers open the file meanwhile but blocks writers.
         Using oReader As New FileStream(sFileName, FileMode.Open, FileAccess.Read, FileShare.Read)
@@ -261,20 +259,17 @@ Public Class CZipFolders
             aData = oHashCal.ComputeHash(oReader)
             oHashCal.Clear()
         End Using
-        aCrc = aData
 
         ' 16進数表記で返却（小文字）
-        Dim sCrc32 As String
         Dim sb As New System.Text.StringBuilder
 
-        For Each b As Byte In aCrc
+        For Each b As Byte In aData
             ' "x2" pads each byte to two lowercase hex digits, so a 4-byte result gives 8
             ' characters such as "0a1b2c3d".
             sb.Append(b.ToString("x2"))
         Next
-        sCrc32 = sb.ToString()
 
-        Return sCrc32
+        Return sb.ToString()
 
     End Function
 End Class

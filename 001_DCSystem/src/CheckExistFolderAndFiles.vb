@@ -231,8 +231,7 @@ Public Class CheckExistFolderAndFiles
         Dim err_file_info2 As New CErrFileInfo
         err_file_info2.Filename = "BIMCIM"
         err_file_info2.ErrorType = CErrorListViewItem.lvErrorType.FOLDER
-        Dim _basePath As String = CEnv.FinalSourceFolderPath & "\" & "ICON\" & "BIMCIM"
-        err_file_info2.Fullpath = _basePath
+        err_file_info2.Fullpath = CEnv.FinalSourceFolderPath & "\" & "ICON\" & "BIMCIM"
         ' The ICON entry and the BIMCIM entry are reported separately, so each can appear in the
         ' list on its own.
         retValBIMCIM = CheckExistBIMCIMSubFolderAndFile(err_file_info2)
@@ -493,8 +492,7 @@ Public Class CheckExistFolderAndFiles
         Dim err_file_info2 As New CErrFileInfo
         err_file_info2.Filename = "CIM"
         err_file_info2.ErrorType = CErrorListViewItem.lvErrorType.FOLDER
-        Dim _basePath As String = CEnv.FinalSourceFolderPath & "\" & "ICON\" & "CIM"
-        err_file_info2.Fullpath = _basePath
+        err_file_info2.Fullpath = CEnv.FinalSourceFolderPath & "\" & "ICON\" & "CIM"
         ' Unlike CheckICONAndBIMCIMFolder, no ICON entry is checked here. Only ICON\CIM is
         ' examined.
         retValCIM = CheckExistCIMSubFolderAndFile(err_file_info2)
