@@ -122,8 +122,8 @@ Public Class CFileInfo
             End If
             ' Image indices refer to the tree view's image list. A DoubleClick action switches to
             ' index 5 below.
-            tree_node.ImageIndex = 2
-            tree_node.SelectedImageIndex = 2
+            tree_node.ImageIndex = CEntryInfo.IconNumber.FLOPPY
+            tree_node.SelectedImageIndex = CEntryInfo.IconNumber.FLOPPY
             tree_node.Checked = True
             tree_node_col.Add(tree_node)
             tree_node.EntryInfo = Me
@@ -154,12 +154,12 @@ Public Class CFileInfo
             Else
                 tree_node.Text = Me.Title & " (" & Me.Name & ")"
             End If
-            tree_node.ImageIndex = 2
-            tree_node.SelectedImageIndex = 2
+            tree_node.ImageIndex = CEntryInfo.IconNumber.FLOPPY
+            tree_node.SelectedImageIndex = CEntryInfo.IconNumber.FLOPPY
             tree_node.Checked = True
             If Me.DoubleClick <> "" Then
-                tree_node.ImageIndex = 5
-                tree_node.SelectedImageIndex = 5
+                tree_node.ImageIndex = CEntryInfo.IconNumber.LEDGER
+                tree_node.SelectedImageIndex = CEntryInfo.IconNumber.LEDGER
             End If
             ' An invisible node is not added, but its children are still built under the detached
             ' node, so they do not appear either.
