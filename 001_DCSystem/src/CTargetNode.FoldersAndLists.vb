@@ -398,9 +398,6 @@ Partial Public Class CTargetNode
   ''' </summary>
   ''' <param name="err_file_info">エラーファイル情報</param>
   ''' <returns>常に True</returns>
-  ''' <history>
-  ''' 2013/03/09 決定
-  ''' </history>
   Function CheckSeqBFile(ByVal err_file_info As CErrFileInfo) As Boolean
 
     Call CLog.WriteLine(CLog.Level.Debug, "start")

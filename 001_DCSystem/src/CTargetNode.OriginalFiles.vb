@@ -305,7 +305,7 @@ Partial Public Class CTargetNode
             End If
 
 
-            ' 2020-06-22 #78対応 命名規約と一致するか
+            ' 命名規約と一致するか
 
             Dim def_tagname = m_CurrentCheckFunc.ArgTagNameList(1)
 
