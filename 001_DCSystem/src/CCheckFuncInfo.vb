@@ -14,7 +14,7 @@ Public Class CCheckFuncInfo
     ''' 関数名
     ''' </summary>
     ''' <remarks>
-    ''' 議長表記用のデータであり、議長表記の仕様が変わると変化せざるを得ないプロパティ
+    ''' シグニチャ表記用のデータであり、シグニチャ表記の仕様が変わると変化せざるを得ないプロパティ
     ''' </remarks>
     Private m_Signature As String
 
@@ -115,7 +115,7 @@ Public Class CCheckFuncInfo
     End Sub
 
     ''' <summary>
-    ''' 議長表記を解析し、実際の参照すべき値付きタグへの参照リスト(キータグをobject_nameに関連づくものに限定)を作成する
+    ''' シグニチャ表記を解析し、実際の参照すべき値付きタグへの参照リスト(キータグをobject_nameに関連づくものに限定)を作成する
     ''' </summary>
     ''' <param name="target_node_manager">
     ''' チェック対象の値付きタグ情報マネージャ

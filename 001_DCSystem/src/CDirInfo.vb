@@ -67,7 +67,7 @@ Public Class CDirInfo
         Dim cloneObj As CDirInfo
         ' まずは失敗したときを考えて、単純にMemberwiseCloneメソッドを呼び出す
         cloneObj = Me.ShallowCopy
-        ' 深いクローン操作子宮
+        ' 深いクローン操作
         cloneObj.Children = New List(Of CEntryInfo)
         For Each child As CEntryInfo In Me.Children
             cloneObj.Children.Add(child.Clone)

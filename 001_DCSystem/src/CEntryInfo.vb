@@ -208,7 +208,7 @@ Public MustInherit Class CEntryInfo
     End Property
 
     ''' <summary>
-    ''' 可変項目を展開する時に使用するベースタグ（自信にもちません）
+    ''' 可変項目を展開する時に使用するベースタグ（自身にもちません）
     ''' </summary>
     Private m_BaseTag As String = ""
     ''' <summary>

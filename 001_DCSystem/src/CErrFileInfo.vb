@@ -11,7 +11,7 @@ Public Class CErrFileInfo
     ''' </summary>
     Private m_ErrNodeMsgList As New List(Of CErrNodeMsg)
     ''' <summary>
-    ''' エラーの種類（不正な XML か、不正な HTML か）
+    ''' エラーの種類（不正な XML か、フォルダ・ファイルの欠落か）
     ''' </summary>
     Private m_ErrorType As CErrorListViewItem.lvErrorType = CErrorListViewItem.lvErrorType.XML
     ''' <summary>
@@ -53,7 +53,7 @@ Public Class CErrFileInfo
         End Get
     End Property
     ''' <summary>
-    ''' エラーの種類（不正な XML か、不正な HTML か）
+    ''' エラーの種類（不正な XML か、フォルダ・ファイルの欠落か）
     ''' </summary>
     ''' <returns></returns>
     Public Property ErrorType() As CErrorListViewItem.lvErrorType

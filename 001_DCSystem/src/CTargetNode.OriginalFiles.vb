@@ -6,7 +6,7 @@ Imports DorviRel
 
 Partial Public Class CTargetNode
 
-#Region "プパティ"
+#Region "プロパティ"
 
 #End Region
 

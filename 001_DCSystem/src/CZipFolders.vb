@@ -7,7 +7,7 @@ Imports ICSharpCode.SharpZipLib.Zip
 Imports System.IO
 
 ''' <summary>
-''' ZIP化対象となるフォルダの人と処理を担当するクラス
+''' ZIP化対象となるフォルダの処理を担当するクラス
 ''' </summary>
 Public Class CZipFolders
     'ZIP化対象アイテム番号
@@ -30,10 +30,10 @@ Public Class CZipFolders
     '終了を通知する
     Public Event EndZip(ByVal sender As CZipFolders)
 
-    '飾り フォルダ情報
+    'フォルダ情報
     Private m_Folders As ArrayList
     ''' <summary>
-    ''' ZIP化対象の"品等、仕向国、XMLかVSの区分名"配列
+    ''' ZIP化対象のフォルダ名
     ''' </summary>
     ''' <param name="index"></param>
     ''' <returns></returns>

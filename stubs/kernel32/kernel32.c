@@ -1,7 +1,7 @@
 /*
  * Stand-in for kernel32.dll (Windows) as 001_DCSystem's CTargetNode uses it for the PDF check:
  * LoadLibraryA, GetProcAddress and FreeLibrary, over dlopen / dlsym / dlclose.
- * Mono maps "kernel32" to this library's libkernel32.so by the dllmap in dllmap.config.
+ * Mono maps "kernel32" to this library's libkernel32.so by the dllmap in the check program's App.config.
  * A Windows path ("C:\dir\DcPDFCk.dll") has its backslashes turned to '/', and a name ending in ".dll"
  * is loaded as "lib<name>.so" from the same folder (e.g. libDcPDFCk.so beside the program).
  */
