@@ -141,9 +141,9 @@ Public Class CEntryManager
         root_entry_info.Dump("dump_RootEntryInfo_06.txt")
 
         '見つかったタイトルとフォルダを表す構造体を、構造体のコレクションの初めの状態に戻す()
-        Dim file_path_dic As Dictionary(Of String, DorviRel.CCheckFolderInfo) = CCheckFolderManager.TargetTitleMap
-        For Each key As String In file_path_dic.Keys
-            Dim check_folder_info As CCheckFolderInfo = file_path_dic.Item(key)
+        Dim target_title_map As Dictionary(Of String, DorviRel.CCheckFolderInfo) = CCheckFolderManager.TargetTitleMap
+        For Each key As String In target_title_map.Keys
+            Dim check_folder_info As CCheckFolderInfo = target_title_map.Item(key)
             ' The root must be a CDirInfo. SetVisible overwrites descendants, so when targets are
             ' nested, the entry handled later wins.
             Dim target_dir As CDirInfo = CType(root_entry_info, DC_System.CDirInfo).GetDirInfoByName(check_folder_info.Target, check_folder_info.Title)

@@ -297,13 +297,12 @@ Partial Public Class CTargetNode
 	Private Function CheckGrndtstOrgFilenameMain_ArgCount4(ByVal err_file_info As CErrFileInfo) As Boolean
 		Dim folder As String = Me.m_CurrentCheckFunc.ArgTagNameList.Item(0)			'「施工/工種別出来高管理資料」
 		Dim arg2 As String = Me.m_CurrentCheckFunc.ArgTagNameList.Item(1)	       '「前工種」
-		Dim err_arg_key3 As String = Me.m_CurrentCheckFunc.ArgTagNameList.Item(2)	 '「(施工)」
+		Dim arg3 As String = Me.m_CurrentCheckFunc.ArgTagNameList.Item(2)	 '「(施工)」
 		Dim err_arg_key4 As String = Me.m_CurrentCheckFunc.ArgTagNameList.Item(3)	 '「設計照査」
 
 		Dim org_filename As String = Me.m_Value
 		Dim ref_node_list = Me.m_CurrentCheckFunc.GetRefNodeList(arg2)
 		Dim ref_err_arg_key4 As String = CExternalMessage.Msg(err_arg_key4)		'「設計照査」
-		Dim arg3 As String = err_arg_key3	'  "(施工)"を追加
 		' The third argument is appended to the referenced folder name. Folder "F1/F2", referenced
 		' value "P" and argument "S" give F1\F2\PS.
 		Dim sub_folder As String = folder.Replace("/", "\") & "\" & ref_node_list(0).Value & arg3  '「施工/工種別出来高管理資料\前工種(施工)」

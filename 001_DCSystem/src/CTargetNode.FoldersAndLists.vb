@@ -289,15 +289,15 @@ Partial Public Class CTargetNode
         'エラーをはく
         '例：フォルダ名が00_リンゴでターゲットフォルダも00_リンゴの場合はOK
         '　　XXXにターゲットフォルダが含まれていない場合、エラー
-        Dim folderName2 As String = IO.Path.GetFileNameWithoutExtension(CEnv.SourceFolderPath)
-        Dim msg As String
+        Dim sourceFolderName As String = IO.Path.GetFileNameWithoutExtension(CEnv.SourceFolderPath)
+        Dim checkedName As String
         If relativePath <> "ROOT" Then
-          msg = relativePath
+          checkedName = relativePath
         Else
-          msg = folderName
+          checkedName = folderName
         End If
 
-        If Not msg.Contains(folderName2) Then
+        If Not checkedName.Contains(sourceFolderName) Then
           Exit Try
         End If
       End If

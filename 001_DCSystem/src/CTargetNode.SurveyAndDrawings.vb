@@ -525,7 +525,7 @@ Partial Public Class CTargetNode
                     End If
 
                     '「4文字目が示す工種の図面として間違った値が入っています。」
-                    Const MCODE_ERR_38 As CExternalMessage.MCode = CExternalMessage.MCode.MCode310
+                    Const DRAWING_KIND_ERR_CODE As CExternalMessage.MCode = CExternalMessage.MCode.MCode310
                     Dim drawing_dir As String = CFiles.GetDrawingDir(TargetNodeManager.XmlDoctypeSystemId)
                     Dim zumen_setting_filepath As String = ""
                     ' The kind-of-drawing table depends on the work kind. Any kind other than "電通"
@@ -549,7 +549,7 @@ Partial Public Class CTargetNode
                         column4th = file_name.Substring(2, 2)
                         If zumen_map.ContainsKey(column4th) = False Then
                             CLog.WriteLine(CLog.Level.Error, [Enum].GetName(GetType(CEnv.DcKind), CEnv.DcKind.CHK_ZUMENKIND) & " base_name_3_4th:" & column4th)
-                            err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(MCODE_ERR_38), column4th, CUtility.MapKeyToCsv(zumen_map)), Me))
+                            err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(DRAWING_KIND_ERR_CODE), column4th, CUtility.MapKeyToCsv(zumen_map)), Me))
                         End If
                         ' These kind codes set set_standard, which is passed to the P21 content
                         ' check.
@@ -560,13 +560,13 @@ Partial Public Class CTargetNode
                     End If
 
                     '「ファイルの拡張子として間違った値が入っています。」
-                    Const MCODE_ERR_43 As CExternalMessage.MCode = CExternalMessage.MCode.MCode311
+                    Const FILE_EXT_ERR_CODE As CExternalMessage.MCode = CExternalMessage.MCode.MCode311
                     ' The older rule accepts an extension of any length made of letters and
                     ' digits. The newer rule below requires exactly three.
                     Dim detail_file_ext_pattern = "^\.[0-9a-zA-Z]+$"
                     If CUtility.IsMatch(file_extension, detail_file_ext_pattern) = False Then
                         CLog.WriteLine(CLog.Level.Error, "ext_name:" & file_extension)
-                        err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(MCODE_ERR_43), Me))
+                        err_file_info.AddMessage(New CErrNodeMsg(CExternalMessage.Msg(FILE_EXT_ERR_CODE), Me))
                     End If
                 Else
                     'ファイル名の検証(4桁目専用）

@@ -361,10 +361,10 @@ Partial Public Class CTargetNode
                 ' message shows that folder relative to FinalSourceFolderPath with forward
                 ' slashes, so an XML under FinalSourceFolderPath\DRAWING reports "DRAWING".
                 Dim parent_path As String = IO.Path.GetDirectoryName(TargetNodeManager.TargetXmlFilename)
-                Dim parent_folder_narrow_relative As String = parent_path.Replace(CEnv.FinalSourceFolderPath & "\", "")
+                Dim parent_folder_relative As String = parent_path.Replace(CEnv.FinalSourceFolderPath & "\", "")
                 If IO.File.Exists(parent_path & "\" & m_Value) Then
                 Else
-                    err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.E0073), parent_folder_narrow_relative.Replace("\", "/"), m_Value), {Me}))
+                    err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.E0073), parent_folder_relative.Replace("\", "/"), m_Value), {Me}))
                 End If
             End If
         End If

@@ -248,7 +248,7 @@ Public Class CTargetNodeManager
             CLog.WriteLine(CLog.Level.ErrConst, "")
             Return False
         End If
-        ' m_CheckNodeList内でelementの最後に追加されたものについて値を設定する
+        ' m_TargetNodeList内でelementの最後に追加されたものについて値を設定する
         Dim target_node As CTargetNode = m_TargetNodeList(m_TargetNodeList.Count - 1)
         ' Targets the most recently added element, not the innermost open one. A later text
         ' node replaces the earlier Value, so text after a child's end tag lands on that
