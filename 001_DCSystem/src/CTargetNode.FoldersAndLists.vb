@@ -31,36 +31,36 @@ Partial Public Class CTargetNode
     Dim LC_zahyou_keiObj As List(Of CTargetNode) = m_CurrentCheckFunc.GetRefNodeList(tag_name5)
     Dim LC_zahyou_xObj As List(Of CTargetNode) = m_CurrentCheckFunc.GetRefNodeList(tag_name6)
     Dim LC_zahyou_yObj As List(Of CTargetNode) = m_CurrentCheckFunc.GetRefNodeList(tag_name7)
-    Dim is_entry1 As Boolean = False
+    Dim is_latitude_entry As Boolean = False
     ' Only the first node of each list counts. An empty list and an empty value both mean "not
     ' entered".
     If LC_ido1Obj.Count > 0 Then
       If Not String.IsNullOrEmpty(LC_ido1Obj(0).Value) Then
-        is_entry1 = True
+        is_latitude_entry = True
       End If
     End If
-    Dim is_entry2 As Boolean = False
+    Dim is_longitude_entry As Boolean = False
     If LC_keido1Obj.Count > 0 Then
       If Not String.IsNullOrEmpty(LC_keido1Obj(0).Value) Then
-        is_entry2 = True
+        is_longitude_entry = True
       End If
     End If
-    Dim is_entry3 As Boolean = False
+    Dim is_plane_system_entry As Boolean = False
     If LC_zahyou_keiObj.Count > 0 Then
       If Not String.IsNullOrEmpty(LC_zahyou_keiObj(0).Value) Then
-        is_entry3 = True
+        is_plane_system_entry = True
       End If
     End If
-    Dim is_entry4 As Boolean = False
+    Dim is_plane_x_entry As Boolean = False
     If LC_zahyou_xObj.Count > 0 Then
       If Not String.IsNullOrEmpty(LC_zahyou_xObj(0).Value) Then
-        is_entry4 = True
+        is_plane_x_entry = True
       End If
     End If
-    Dim is_entry5 As Boolean = False
+    Dim is_plane_y_entry As Boolean = False
     If LC_zahyou_yObj.Count > 0 Then
       If Not String.IsNullOrEmpty(LC_zahyou_yObj(0).Value) Then
-        is_entry5 = True
+        is_plane_y_entry = True
       End If
     End If
 
@@ -94,32 +94,32 @@ Partial Public Class CTargetNode
           Select Case LC_z_X_KOUSITENObj(0).Value
             Case "00", "01"
               '基本点情報が指定されたとき
-              If is_entry1 Or is_entry2 Or is_entry3 Or is_entry4 Or is_entry5 Then
+              If is_latitude_entry Or is_longitude_entry Or is_plane_system_entry Or is_plane_x_entry Or is_plane_y_entry Then
                 ' If either latitude or longitude is given, both are required and the plane
                 ' coordinates are not examined. Otherwise the system number, X and Y must all be
                 ' present.
-                If is_entry1 Or is_entry2 Then
+                If is_latitude_entry Or is_longitude_entry Then
                   '緯度経度が指定されたとき
-                  If Not is_entry1 Then
+                  If Not is_latitude_entry Then
                     err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.ERR_SEKKEITEN_FORMAT_INVALID_2), "基準点情報緯度"), _
                                                     New CTargetNode() {FirstNodeOrMe(LC_ido1Obj)}))
                   End If
-                  If Not is_entry2 Then
+                  If Not is_longitude_entry Then
                     err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.ERR_SEKKEITEN_FORMAT_INVALID_2), "基準点情報経度"), _
                                                     New CTargetNode() {FirstNodeOrMe(LC_keido1Obj)}))
                   End If
                 Else
                   '緯度経度が指定されていない場合
-                  If Not (is_entry3 And is_entry4 And is_entry5) Then
-                    If Not is_entry3 Then
+                  If Not (is_plane_system_entry And is_plane_x_entry And is_plane_y_entry) Then
+                    If Not is_plane_system_entry Then
                       err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.ERR_SEKKEITEN_FORMAT_INVALID_2), "基準点情報平面直角座標系番号"), _
                                                     New CTargetNode() {FirstNodeOrMe(LC_zahyou_keiObj)}))
                     End If
-                    If Not is_entry4 Then
+                    If Not is_plane_x_entry Then
                       err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.ERR_SEKKEITEN_FORMAT_INVALID_2), "基準点情報平面直角座標X座標"), _
                                                     New CTargetNode() {FirstNodeOrMe(LC_zahyou_xObj)}))
                     End If
-                    If Not is_entry5 Then
+                    If Not is_plane_y_entry Then
                       err_file_info.AddMessage(New CErrNodeMsg(String.Format(CExternalMessage.Msg(CExternalMessage.MCode.ERR_SEKKEITEN_FORMAT_INVALID_2), "基準点情報平面直角座標Y座標"), _
                                                     New CTargetNode() {FirstNodeOrMe(LC_zahyou_yObj)}))
                     End If
