@@ -141,11 +141,11 @@ Partial Public Class CTargetNode
             End If
 
             ' 写真登録票が置かれているZIP格納ディレクトリを取得
-            Dim parent_dir As String = TargetNodeManager.TargetXmlFilename
+            Dim target_xml_filename As String = TargetNodeManager.TargetXmlFilename
             ' The register XML is expected one folder below the delivery root. For example,
             ' "C:\w\PHOTO\PHOTO.XML" gives the root "C:\w", and the folder "PHOTO/PIC" becomes
             ' "C:\w\PHOTO\PIC".
-            Dim photo_dir = System.IO.Directory.GetParent(parent_dir).Parent.FullName & "\" & photo_foldername.Replace("/", "\")
+            Dim photo_dir = System.IO.Directory.GetParent(target_xml_filename).Parent.FullName & "\" & photo_foldername.Replace("/", "\")
             Dim target_file_fullname As String = photo_dir & "\" & value
 
             CLog.WriteLine(CLog.Level.DEBUG, "target_file_fullname=" & target_file_fullname)
@@ -184,8 +184,8 @@ Partial Public Class CTargetNode
             Dim photo_foldername = tagname
 
             ' 写真登録票が置かれているZIP格納ディレクトリを取得
-            Dim parent_dir As String = TargetNodeManager.TargetXmlFilename
-            Dim photo_dir = System.IO.Directory.GetParent(parent_dir).Parent.FullName & "\" & photo_foldername.Replace("/", "\")
+            Dim target_xml_filename As String = TargetNodeManager.TargetXmlFilename
+            Dim photo_dir = System.IO.Directory.GetParent(target_xml_filename).Parent.FullName & "\" & photo_foldername.Replace("/", "\")
             Dim target_file_fullname As String = photo_dir & "\" & value
 
             CLog.WriteLine(CLog.Level.DEBUG, "target_file_fullname=" & target_file_fullname)
@@ -293,8 +293,8 @@ Partial Public Class CTargetNode
             Dim photo_foldername = tagname
 
             ' 写真登録票が置かれているZIP格納ディレクトリを取得
-            Dim parent_dir As String = TargetNodeManager.TargetXmlFilename
-            Dim photo_dir = System.IO.Directory.GetParent(parent_dir).Parent.FullName & "\" & photo_foldername.Replace("/", "\")
+            Dim target_xml_filename As String = TargetNodeManager.TargetXmlFilename
+            Dim photo_dir = System.IO.Directory.GetParent(target_xml_filename).Parent.FullName & "\" & photo_foldername.Replace("/", "\")
             Dim target_file_fullname As String = photo_dir & "\" & value
 
             CLog.WriteLine(CLog.Level.DEBUG, "target_file_fullname=" & target_file_fullname)
@@ -389,8 +389,8 @@ Partial Public Class CTargetNode
                         End If
                     End If
                     ' 測量フォルダパスを取得
-                    Dim parent_dir As String = TargetNodeManager.TargetXmlFilename
-                    Dim survey_dir = System.IO.Directory.GetParent(parent_dir).Parent.FullName & "\" & dir_name
+                    Dim target_xml_filename As String = TargetNodeManager.TargetXmlFilename
+                    Dim survey_dir = System.IO.Directory.GetParent(target_xml_filename).Parent.FullName & "\" & dir_name
                     Dim target_file_fullname As String = survey_dir & "\" & value
 
                     CLog.WriteLine(CLog.Level.DEBUG, "target_file_fullname=" & target_file_fullname)
