@@ -634,17 +634,17 @@ Partial Public Class CTargetNode
         ' The CSV folder follows the XML base name; any other name leaves csv_path empty.
         Select Case UCase(index_name)
             Case "INDEX_C"
-                csv_path = CFiles.GetInexCDir(doctype_system_id)
+                csv_path = CFiles.GetIndexCDir(doctype_system_id)
             Case "INDEX_EC"
-                csv_path = CFiles.GetInexECDir(doctype_system_id)
+                csv_path = CFiles.GetIndexECDir(doctype_system_id)
             Case "INDEX_MC"
-                csv_path = CFiles.GetInexMCDir(doctype_system_id)
+                csv_path = CFiles.GetIndexMCDir(doctype_system_id)
             Case "INDEX_D"
-                csv_path = CFiles.GetInexDDir(doctype_system_id)
+                csv_path = CFiles.GetIndexDDir(doctype_system_id)
             Case "INDEX_ED"
-                csv_path = CFiles.GetInexEDDir(doctype_system_id)
+                csv_path = CFiles.GetIndexEDDir(doctype_system_id)
             Case "INDEX_MD"
-                csv_path = CFiles.GetInexMDDir(doctype_system_id)
+                csv_path = CFiles.GetIndexMDDir(doctype_system_id)
         End Select
 
         Select Case external_code_type

@@ -46,42 +46,42 @@ Public Class CFiles
     ''' <summary>
     ''' INDEX_C.XML 用の CHK_CORINS.CSV のフォルダ
     ''' </summary>
-    Public Shared Function GetInexCDir(doctype_system_id As String) As String
+    Public Shared Function GetIndexCDir(doctype_system_id As String) As String
         Return CEnv.InstallPath & "\Index\C"
     End Function
 
     ''' <summary>
     ''' INDEX_EC.XML 用の CHK_CORINS.CSV のフォルダ
     ''' </summary>
-    Public Shared Function GetInexECDir(doctype_system_id As String) As String
+    Public Shared Function GetIndexECDir(doctype_system_id As String) As String
         Return CEnv.InstallPath & "\Index\EC"
     End Function
 
     ''' <summary>
     ''' INDEX_MC.XML 用の CHK_CORINS.CSV のフォルダ
     ''' </summary>
-    Public Shared Function GetInexMCDir(doctype_system_id As String) As String
+    Public Shared Function GetIndexMCDir(doctype_system_id As String) As String
         Return CEnv.InstallPath & "\Index\MC"
     End Function
 
     ''' <summary>
     ''' INDEX_D.XML 用の CHK_CORINS.CSV のフォルダ
     ''' </summary>
-    Public Shared Function GetInexDDir(doctype_system_id As String) As String
+    Public Shared Function GetIndexDDir(doctype_system_id As String) As String
         Return CEnv.InstallPath & "\Index\D"
     End Function
 
     ''' <summary>
     ''' INDEX_ED.XML 用の CHK_CORINS.CSV のフォルダ
     ''' </summary>
-    Public Shared Function GetInexEDDir(doctype_system_id As String) As String
+    Public Shared Function GetIndexEDDir(doctype_system_id As String) As String
         Return CEnv.InstallPath & "\Index\ED"
     End Function
 
     ''' <summary>
     ''' INDEX_MD.XML 用の CHK_CORINS.CSV のフォルダ
     ''' </summary>
-    Public Shared Function GetInexMDDir(doctype_system_id As String) As String
+    Public Shared Function GetIndexMDDir(doctype_system_id As String) As String
         Return CEnv.InstallPath & "\Index\MD"
     End Function
 
