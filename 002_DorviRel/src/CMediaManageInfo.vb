@@ -90,9 +90,9 @@ Public Class CMediaManageInfo
     '工事試行名
     Private m_EWorkName As String
     '履行期間-着手
-    Private m_PriodStart As String
+    Private m_PeriodStart As String
     '履行期間-完了
-    Private m_PriodEnd As String
+    Private m_PeriodEnd As String
     '管理番号
     Private m_ManageNumber As String
     '保管場所
@@ -192,18 +192,18 @@ Public Class CMediaManageInfo
     ''' 履行期間-着手
     ''' </summary>
     ''' <remarks></remarks>
-    Public ReadOnly Property PriodStart() As String
+    Public ReadOnly Property PeriodStart() As String
         Get
-            Return m_PriodStart
+            Return m_PeriodStart
         End Get
     End Property
     ''' <summary>
     ''' 履行期間-完了
     ''' </summary>
     ''' <remarks></remarks>
-    Public ReadOnly Property PriodEnd() As String
+    Public ReadOnly Property PeriodEnd() As String
         Get
-            Return m_PriodEnd
+            Return m_PeriodEnd
         End Get
     End Property
     ''' <summary>
@@ -360,8 +360,8 @@ Public Class CMediaManageInfo
         HaborName = ""
         HaborCode = ""
         EWorkName = ""
-        m_PriodStart = ""
-        m_PriodEnd = ""
+        m_PeriodStart = ""
+        m_PeriodEnd = ""
         ManageNumber = ""
         StoragePlace = ""
         StorageMPost = ""
@@ -383,8 +383,8 @@ Public Class CMediaManageInfo
         ' and Initialize stops here.
         Dim doc As XDocument = XDocument.Load(IndexXmlPath)
         '履行期間-着手、完了 履行開始日  工期開始日 - 履行完了日 工期終了日
-        Me.m_PriodStart = Me.GetPriodStart(doc)
-        Me.m_PriodEnd = Me.GetPriodEnd(doc)
+        Me.m_PeriodStart = Me.GetPeriodStart(doc)
+        Me.m_PeriodEnd = Me.GetPeriodEnd(doc)
         '発注者の機関コード
         Me.m_HattyuuCd = Me.GeHattyuuCd(doc)
         '年度、局、部所
@@ -479,29 +479,29 @@ Public Class CMediaManageInfo
     ''' <param name="doc">XML</param>
     ''' <returns>履行期間-着手</returns>
     ''' <remarks></remarks>
-    Private Function GetPriodStart(ByVal doc As XDocument) As String
-        Dim elePriodStart As XElement = Nothing
+    Private Function GetPeriodStart(ByVal doc As XDocument) As String
+        Dim elePeriodStart As XElement = Nothing
         Try
             ' The first tag found wins, in the order 履行期間-着手, 履行開始日, 工期開始日. If that tag's text
             ' does not parse as a date, the later tags are not tried and "" is returned. Single
             ' throws if the chosen tag occurs more than once.
             If doc.Descendants("履行期間-着手").Count <> 0 Then
-                elePriodStart = doc.Descendants("履行期間-着手").Single()
+                elePeriodStart = doc.Descendants("履行期間-着手").Single()
             End If
 
-            If elePriodStart Is Nothing AndAlso doc.Descendants("履行開始日").Count <> 0 Then
-                elePriodStart = doc.Descendants("履行開始日").Single()
+            If elePeriodStart Is Nothing AndAlso doc.Descendants("履行開始日").Count <> 0 Then
+                elePeriodStart = doc.Descendants("履行開始日").Single()
             End If
 
-            If elePriodStart Is Nothing AndAlso doc.Descendants("工期開始日").Count <> 0 Then
-                elePriodStart = doc.Descendants("工期開始日").Single()
+            If elePeriodStart Is Nothing AndAlso doc.Descendants("工期開始日").Count <> 0 Then
+                elePeriodStart = doc.Descendants("工期開始日").Single()
             End If
 
-            If Not elePriodStart Is Nothing Then
+            If Not elePeriodStart Is Nothing Then
                 Dim dtResult As New DateTime
                 ' TryParse uses the current culture. The result is always normalised to
                 ' yyyy-MM-dd, or "" if it cannot be parsed.
-                If (DateTime.TryParse(elePriodStart.Value, dtResult)) Then
+                If (DateTime.TryParse(elePeriodStart.Value, dtResult)) Then
                     Return dtResult.ToString("yyyy-MM-dd")
                 End If
             End If
@@ -511,10 +511,10 @@ Public Class CMediaManageInfo
         Return ""
     End Function
 
-    Private Function GetPriodEnd(ByVal doc As XDocument) As String
+    Private Function GetPeriodEnd(ByVal doc As XDocument) As String
         Dim eleKanryoDate As XElement = Nothing
         Try
-            ' Same precedence as GetPriodStart: 履行期間-完了, then 履行完了日, then 工期終了日. An unparseable
+            ' Same precedence as GetPeriodStart: 履行期間-完了, then 履行完了日, then 工期終了日. An unparseable
             ' first match gives "" without trying the rest.
             If doc.Descendants("履行期間-完了").Count <> 0 Then
                 eleKanryoDate = doc.Descendants("履行期間-完了").Single()
