@@ -386,7 +386,7 @@ Public Class CMediaManageInfo
         Me.m_PeriodStart = Me.GetPeriodStart(doc)
         Me.m_PeriodEnd = Me.GetPeriodEnd(doc)
         '発注者の機関コード
-        Me.m_HattyuuCd = Me.GeHattyuuCd(doc)
+        Me.m_HattyuuCd = Me.GetHattyuuCd(doc)
         '年度、局、部所
         Me.m_Year = "20" & Mid(Me.m_ItemNo, 5, 2)
         ' Characters 1-2 of ItemNo give the bureau code and characters 3-4 the division code. The
@@ -452,7 +452,7 @@ Public Class CMediaManageInfo
     ''' </summary>
     ''' <returns>発注者の機関コード</returns>
     ''' <remarks></remarks>
-    Private Function GeHattyuuCd(ByVal doc As XDocument) As String
+    Private Function GetHattyuuCd(ByVal doc As XDocument) As String
         Dim eleHattyuCode As XElement = Nothing
         Try
             ' 発注者機関コード takes precedence over 発注者コード. Single throws when a tag appears more than
