@@ -15,11 +15,11 @@ Public Class CMediaManageInfo
     Inherits CDeliveryInfo
 
     '格納期間範囲
-    Private Const MIN_STOREAGE_TERM As Integer = 1
+    Private Const MIN_STORAGE_TERM As Integer = 1
     ''' <summary>
     ''' Bounds for the storage term, passed to Validate.CheckRange by CheckStorageTerm.
     ''' </summary>
-    Private Const MAX_STOREAGE_TERM As Integer = 99
+    Private Const MAX_STORAGE_TERM As Integer = 99
 
     ''' <summary>エラー状態　列挙</summary>
     Public Enum CHECK_ERR
@@ -581,7 +581,7 @@ Public Class CMediaManageInfo
     ''' <remarks></remarks>
     Public Function CheckStorageTerm(ByVal value As String) As Boolean
         ' The input is a string, so any conversion to a number happens inside Validate.CheckRange.
-        Return Validate.CheckRange(value, MIN_STOREAGE_TERM, MAX_STOREAGE_TERM)
+        Return Validate.CheckRange(value, MIN_STORAGE_TERM, MAX_STORAGE_TERM)
     End Function
 
     ''' <summary>
