@@ -156,7 +156,7 @@ Public Class CMediaManageInfo
     ''' 港湾名
     ''' </summary>
     ''' <remarks></remarks>
-    Public Property HaborName() As String
+    Public Property HarborName() As String
         Get
             Return m_HarborName
         End Get
@@ -168,7 +168,7 @@ Public Class CMediaManageInfo
     ''' 港湾コード
     ''' </summary>
     ''' <remarks></remarks>
-    Public Property HaborCode() As String
+    Public Property HarborCode() As String
         Get
             Return m_HarborCode
         End Get
@@ -357,8 +357,8 @@ Public Class CMediaManageInfo
         ItemNo = ""
         ' DivisionInfo is never Nothing after construction. Its code and name start as "".
         DivisionInfo = New CDivisionInfo
-        HaborName = ""
-        HaborCode = ""
+        HarborName = ""
+        HarborCode = ""
         EWorkName = ""
         m_PeriodStart = ""
         m_PeriodEnd = ""
@@ -378,7 +378,7 @@ Public Class CMediaManageInfo
     ''' <remarks></remarks>
     Public Sub Initialize()
         'ラベルデータ名称、港湾名を取得
-        GetLabelInfo(Me.EWorkName, Me.HaborName, Me.ItemNo, IndexXmlPath)
+        GetLabelInfo(Me.EWorkName, Me.HarborName, Me.ItemNo, IndexXmlPath)
         ' IndexXmlPath must point to a readable, well-formed XML file, or XDocument.Load throws
         ' and Initialize stops here.
         Dim doc As XDocument = XDocument.Load(IndexXmlPath)
@@ -415,8 +415,8 @@ Public Class CMediaManageInfo
         End If
         'マスタから港湾名で検索し、コードを取得する
         Dim harbor As MstHarbor
-        harbor = serviceClient.FindMstHarbor(Me.ItemNo, Me.HaborName)
-        ' HaborCode stays unchanged when no harbour matches ItemNo and HaborName.
+        harbor = serviceClient.FindMstHarbor(Me.ItemNo, Me.HarborName)
+        ' HarborCode stays unchanged when no harbour matches ItemNo and HarborName.
         If Not harbor Is Nothing Then
             Me.m_HarborCode = harbor.Harbor_Cd
         End If

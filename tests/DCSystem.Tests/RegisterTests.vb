@@ -16,7 +16,7 @@ Public Class RegisterTests
         Dim work_name As String = "", harbor_name As String = "", item_no As String = ""
         CDeliveryInfo.GetLabelInfo(work_name, harbor_name, item_no, "")
         info.EWorkName = work_name
-        info.HaborName = harbor_name
+        info.HarborName = harbor_name
         info.ItemNo = item_no
         info.ManageNumber = "M-0001"
         info.StoragePlace = "書庫A"
