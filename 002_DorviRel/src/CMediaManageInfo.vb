@@ -112,7 +112,7 @@ Public Class CMediaManageInfo
     ''' <summary>
     ''' These start as "" so their read-only getters return "" when Initialize finds nothing.
     ''' </summary>
-    Private m_IndustryTyepid As String = ""
+    Private m_IndustryTypeId As String = ""
     Private m_IndustryName As String = ""
     Private m_Year As String = ""
     Private m_BureauCode As String = ""
@@ -317,7 +317,7 @@ Public Class CMediaManageInfo
 
     Public ReadOnly Property IndustryId() As String
         Get
-            Return m_IndustryTyepid
+            Return m_IndustryTypeId
         End Get
     End Property
     Public ReadOnly Property IndustryName() As String
@@ -398,13 +398,13 @@ Public Class CMediaManageInfo
         Dim serviceClient As EdmsServiceClient = New EdmsServiceClient()
         ' The industry type is looked up by the upper-cased index file name returned by
         ' GetIndexFileName.
-        Dim mstIndustryTyep As MstIndustryType = serviceClient.FindMstIndustryType(GetIndexFileName())
-        If Not mstIndustryTyep Is Nothing Then
-            Me.m_IndustryTyepid = mstIndustryTyep.Industry_Type_Id
+        Dim mstIndustryType As MstIndustryType = serviceClient.FindMstIndustryType(GetIndexFileName())
+        If Not mstIndustryType Is Nothing Then
+            Me.m_IndustryTypeId = mstIndustryType.Industry_Type_Id
         End If
         ' When no industry type is found, both IndustryId and IndustryName keep their initial "".
-        If Not mstIndustryTyep Is Nothing Then
-            Me.m_IndustryName = mstIndustryTyep.Industry_Type_Name
+        If Not mstIndustryType Is Nothing Then
+            Me.m_IndustryName = mstIndustryType.Industry_Type_Name
         End If
 
         'マスタから局名を取得する
