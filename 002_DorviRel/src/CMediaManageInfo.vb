@@ -430,20 +430,20 @@ Public Class CMediaManageInfo
         Next
 
         'テーブルからデータを取得する
-        Dim strageTbl As EntryData
-        strageTbl = serviceClient.FindEntryDataTbl(Me.ItemNo)
+        Dim storageTbl As EntryData
+        storageTbl = serviceClient.FindEntryDataTbl(Me.ItemNo)
         serviceClient.Close()
         ' When no saved entry data exists, the storage fields keep their current values, which are
         ' "" after construction.
-        If Not strageTbl Is Nothing Then
-            ManageNumber = strageTbl.MANAGE_NUMBER
-            StoragePlace = strageTbl.STORAGE_PLACE
-            StorageMPost = strageTbl.STORAGE_MANAGEPOST
-            StorageManager = strageTbl.STORAGE_MANAGER
-            StorageTerm = strageTbl.STORAGE_TERM
-            ResistrantName = strageTbl.REGISTRANT_NAME
-            ResistrantEMail = strageTbl.REGISTRANT_MAILADDRESS
-            Remark = strageTbl.REMARK
+        If Not storageTbl Is Nothing Then
+            ManageNumber = storageTbl.MANAGE_NUMBER
+            StoragePlace = storageTbl.STORAGE_PLACE
+            StorageMPost = storageTbl.STORAGE_MANAGEPOST
+            StorageManager = storageTbl.STORAGE_MANAGER
+            StorageTerm = storageTbl.STORAGE_TERM
+            ResistrantName = storageTbl.REGISTRANT_NAME
+            ResistrantEMail = storageTbl.REGISTRANT_MAILADDRESS
+            Remark = storageTbl.REMARK
         End If
     End Sub
 
