@@ -60,8 +60,8 @@ Public Class FrmRegister
         txtStorageMPost.Text = m_Info.StorageMPost
         txtStorageManager.Text = m_Info.StorageManager
         txtStorageTerm.Text = m_Info.StorageTerm
-        txtRegistrantName.Text = m_Info.ResistrantName
-        txtRegistrantEMail.Text = m_Info.ResistrantEMail
+        txtRegistrantName.Text = m_Info.RegistrantName
+        txtRegistrantEMail.Text = m_Info.RegistrantEMail
         txtRemark.Text = m_Info.Remark
 
         ' 部所一覧（案件番号の部所コードのものを選択）
@@ -94,8 +94,8 @@ Public Class FrmRegister
         m_Info.StorageMPost = txtStorageMPost.Text
         m_Info.StorageManager = txtStorageManager.Text
         m_Info.StorageTerm = txtStorageTerm.Text
-        m_Info.ResistrantName = txtRegistrantName.Text
-        m_Info.ResistrantEMail = txtRegistrantEMail.Text
+        m_Info.RegistrantName = txtRegistrantName.Text
+        m_Info.RegistrantEMail = txtRegistrantEMail.Text
         m_Info.Remark = txtRemark.Text
         If cmbDivision.SelectedItem IsNot Nothing Then
             m_Info.DivisionInfo = CType(cmbDivision.SelectedItem, CMediaManageInfo.CDivisionInfo)
@@ -130,8 +130,8 @@ Public Class FrmRegister
         If msg = "" AndAlso Not m_Info.CheckStorageTerm(m_Info.StorageTerm) Then
             msg = "「" & lblStorageTermTitle.Text & "」は1～99の半角数字で入力してください。"
         End If
-        CheckField(lblRegistrantNameTitle.Text, m_Info.ResistrantName, True, MAX_REGISTRANT_NAME, msg)
-        CheckField(lblRegistrantEMailTitle.Text, m_Info.ResistrantEMail, True, MAX_REGISTRANT_MAILADDRESS, msg)
+        CheckField(lblRegistrantNameTitle.Text, m_Info.RegistrantName, True, MAX_REGISTRANT_NAME, msg)
+        CheckField(lblRegistrantEMailTitle.Text, m_Info.RegistrantEMail, True, MAX_REGISTRANT_MAILADDRESS, msg)
         CheckField(lblRemarkTitle.Text, m_Info.Remark, False, MAX_REMARK, msg)
         Return msg
     End Function
@@ -179,8 +179,8 @@ Public Class FrmRegister
         entry.STORAGE_MANAGEPOST = m_Info.StorageMPost
         entry.STORAGE_MANAGER = m_Info.StorageManager
         entry.STORAGE_TERM = m_Info.StorageTerm
-        entry.REGISTRANT_NAME = m_Info.ResistrantName
-        entry.REGISTRANT_MAILADDRESS = m_Info.ResistrantEMail
+        entry.REGISTRANT_NAME = m_Info.RegistrantName
+        entry.REGISTRANT_MAILADDRESS = m_Info.RegistrantEMail
         entry.REMARK = m_Info.Remark
         Dim item As New ScheduleItem(entry, enType, m_Info.EWorkName, dtStart)
         Dim schedule As New ScheduleList

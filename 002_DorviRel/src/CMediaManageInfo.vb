@@ -104,9 +104,9 @@ Public Class CMediaManageInfo
     '格納期間
     Private m_StorageTerm As String
     '登録者名
-    Private m_ResistrantName As String
+    Private m_RegistrantName As String
     'メールアドレス
-    Private m_ResistrantEMail As String
+    Private m_RegistrantEMail As String
     '備考
     Private m_Remark As String
     ''' <summary>
@@ -270,24 +270,24 @@ Public Class CMediaManageInfo
     ''' 登録者名
     ''' </summary>
     ''' <remarks></remarks>
-    Public Property ResistrantName() As String
+    Public Property RegistrantName() As String
         Get
-            Return m_ResistrantName
+            Return m_RegistrantName
         End Get
         Set(ByVal value As String)
-            m_ResistrantName = value
+            m_RegistrantName = value
         End Set
     End Property
     ''' <summary>
     ''' メールアドレス
     ''' </summary>
     ''' <remarks></remarks>
-    Public Property ResistrantEMail() As String
+    Public Property RegistrantEMail() As String
         Get
-            Return m_ResistrantEMail
+            Return m_RegistrantEMail
         End Get
         Set(ByVal value As String)
-            m_ResistrantEMail = value
+            m_RegistrantEMail = value
         End Set
     End Property
     ''' <summary>
@@ -367,8 +367,8 @@ Public Class CMediaManageInfo
         StorageMPost = ""
         StorageManager = ""
         StorageTerm = ""
-        ResistrantName = ""
-        ResistrantEMail = ""
+        RegistrantName = ""
+        RegistrantEMail = ""
         Remark = ""
     End Sub
 
@@ -441,8 +441,8 @@ Public Class CMediaManageInfo
             StorageMPost = storageTbl.STORAGE_MANAGEPOST
             StorageManager = storageTbl.STORAGE_MANAGER
             StorageTerm = storageTbl.STORAGE_TERM
-            ResistrantName = storageTbl.REGISTRANT_NAME
-            ResistrantEMail = storageTbl.REGISTRANT_MAILADDRESS
+            RegistrantName = storageTbl.REGISTRANT_NAME
+            RegistrantEMail = storageTbl.REGISTRANT_MAILADDRESS
             Remark = storageTbl.REMARK
         End If
     End Sub
@@ -638,8 +638,8 @@ Public Class CMediaManageInfo
             xelem.SetAttribute("STORAGE_PLACE", Me.StoragePlace)
             xelem.SetAttribute("STORAGE_MANAGEPOST", Me.StorageMPost)
             xelem.SetAttribute("STORAGE_MANAGER", Me.StorageManager)
-            xelem.SetAttribute("RESISTRANT_NAME", Me.ResistrantName)
-            xelem.SetAttribute("RESISTRANT_MAILADDRESS", Me.ResistrantEMail)
+            xelem.SetAttribute("RESISTRANT_NAME", Me.RegistrantName)
+            xelem.SetAttribute("RESISTRANT_MAILADDRESS", Me.RegistrantEMail)
             xelem.SetAttribute("REMARK", Me.Remark)
 
             entryElem.AppendChild(xelem)

@@ -23,8 +23,8 @@ Public Class RegisterTests
         info.StorageMPost = "課長"
         info.StorageManager = "港湾太郎"
         info.StorageTerm = "10"
-        info.ResistrantName = "登録花子"
-        info.ResistrantEMail = "user@example.com"
+        info.RegistrantName = "登録花子"
+        info.RegistrantEMail = "user@example.com"
         Return info
     End Function
 
