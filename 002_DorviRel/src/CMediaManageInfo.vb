@@ -653,7 +653,7 @@ Public Class CMediaManageInfo
 
             ' StorageTerm is written as entered. It is range-checked only where CheckStorageTerm
             ' is called.
-            xelem.SetAttribute("STORAGE_TERM", CStr(Me.StorageTerm))
+            xelem.SetAttribute("STORAGE_TERM", Me.StorageTerm)
 
             entryElem.AppendChild(xelem)
             'TBL_ENTRYSTATE
