@@ -75,7 +75,7 @@ Public Class CProhibitValidate
     ''' </summary>
     ''' <param name="bytes">バイト配列</param>
     ''' <returns>符号なしバイト配列</returns>
-    Private Function asUbytes(ByVal bytes As Byte()) As Integer()
+    Private Function AsUnsignedBytes(ByVal bytes As Byte()) As Integer()
         Dim vals As Integer() = New Integer(bytes.Length - 1) {}
         For i As Integer = 0 To bytes.Length - 1
             ' Byte is already 0 to 255, so the mask keeps each value as it is: &H9B gives 155.
@@ -91,7 +91,7 @@ Public Class CProhibitValidate
     Public Function isAllowedChar(ByVal test_ch As Char) As Boolean
 
         Dim ch As String = test_ch.ToString()
-        Dim test_val As Integer() = asUbytes(Encoding.GetEncoding("Shift_JIS").GetBytes(ch))
+        Dim test_val As Integer() = AsUnsignedBytes(Encoding.GetEncoding("Shift_JIS").GetBytes(ch))
 
         ' One Shift_JIS byte means a single-byte character. Values 0 to 126 are refused and
         ' higher ones are accepted.
