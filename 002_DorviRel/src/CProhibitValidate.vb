@@ -5,7 +5,7 @@ Imports System.IO
 ''' 使用可能な不正文字列クラス
 ''' </summary>
 Public Class CProhibitValidate
-    Private m_ProhibitCharsList As List(Of String)
+    Private m_AllowedCharsList As List(Of String)
     ''' <summary>
     ''' Created when the type initializes, so GetInstance normally hands back this one instance
     ''' and the file is read once.
@@ -18,7 +18,7 @@ Public Class CProhibitValidate
     Private Sub Init()
 
         Try
-            m_ProhibitCharsList = getAllowedChars()
+            m_AllowedCharsList = getAllowedChars()
         Catch ex As Exception
             CLog.WriteLine(CLog.Level.Warning, ex.Message)
         End Try
@@ -29,7 +29,7 @@ Public Class CProhibitValidate
 
         ' Only Init calls this, and there the field is still Nothing, so the file is always
         ' read.
-        If IsNothing(m_ProhibitCharsList) = True Then
+        If IsNothing(m_AllowedCharsList) = True Then
 
             Try
                 Dim reading_chars As List(Of String) = New List(Of String)
@@ -53,7 +53,7 @@ Public Class CProhibitValidate
 
         End If
 
-        Return m_ProhibitCharsList
+        Return m_AllowedCharsList
     End Function
 
     ''' <summary>
@@ -100,7 +100,7 @@ Public Class CProhibitValidate
         Else
             ' A multi-byte character passes only when it is absent from the loaded list. Without a
             ' list (its file could not be read) it is not judged and gives False.
-            Return (m_ProhibitCharsList IsNot Nothing AndAlso m_ProhibitCharsList.Contains(ch) = False)
+            Return (m_AllowedCharsList IsNot Nothing AndAlso m_AllowedCharsList.Contains(ch) = False)
         End If
 
     End Function
