@@ -332,8 +332,8 @@ Public Class CCharTypeInfo
                 CLog.WriteLine(CLog.Level.Warning, "ch_len=" & ch_len)
             End If
 
-            ' CProhibitValidate.GetInstance().isAllowedChar()で入力可能か、不可かの判断
-            If CProhibitValidate.GetInstance().isAllowedChar(ch) = True Then
+            ' CProhibitValidate.GetInstance().IsProhibitedChar()で入力可能か、不可かの判断
+            If CProhibitValidate.GetInstance().IsProhibitedChar(ch) = True Then
                 ' 入力不可文字の場合 
                 m_CharEnableArray(target_index) = CharEnable.PROHIBIT_CHAR
                 m_HasProhibitChar = True

@@ -85,20 +85,20 @@ Public Class CProhibitValidate
     End Function
 
     ''' <summary>
-    ''' 使用可能な文字かを判定する
+    ''' 使用できない文字かを判定する
     ''' ※InputValidator_Productionから持ってきた
     ''' </summary>
-    Public Function isAllowedChar(ByVal test_ch As Char) As Boolean
+    Public Function IsProhibitedChar(ByVal test_ch As Char) As Boolean
 
         Dim ch As String = test_ch.ToString()
         Dim test_val As Integer() = AsUnsignedBytes(Encoding.GetEncoding("Shift_JIS").GetBytes(ch))
 
-        ' One Shift_JIS byte means a single-byte character. Values 0 to 126 are refused and
-        ' higher ones are accepted.
+        ' One Shift_JIS byte means a single-byte character. Values 0 to 126 are allowed and
+        ' higher ones are prohibited.
         If test_val.Length = 1 Then
             Return test_val(0) > 126
         Else
-            ' A multi-byte character passes only when it is absent from the loaded list. Without a
+            ' A multi-byte character is prohibited only when it is absent from the loaded list. Without a
             ' list (its file could not be read) it is not judged and gives False.
             Return (m_AllowedCharsList IsNot Nothing AndAlso m_AllowedCharsList.Contains(ch) = False)
         End If

@@ -207,11 +207,10 @@ Public Class UtilityTests
     <Fact>
     Public Sub ProhibitedChars_FollowShippedTable()
         Dim validator As CProhibitValidate = CProhibitValidate.GetInstance()
-        ' isAllowedChar returns True for a prohibited character.
-        Assert.False(validator.isAllowedChar("漢"c))
-        Assert.False(validator.isAllowedChar("ア"c))
-        Assert.True(validator.isAllowedChar("①"c))
-        Assert.True(validator.isAllowedChar("ｱ"c))
+        Assert.False(validator.IsProhibitedChar("漢"c))
+        Assert.False(validator.IsProhibitedChar("ア"c))
+        Assert.True(validator.IsProhibitedChar("①"c))
+        Assert.True(validator.IsProhibitedChar("ｱ"c))
     End Sub
 
     <Fact>
@@ -220,7 +219,7 @@ Public Class UtilityTests
         File.Move(table, table & ".bak")
         Try
             Dim validator As CProhibitValidate = CType(Activator.CreateInstance(GetType(CProhibitValidate), True), CProhibitValidate)
-            Assert.False(validator.isAllowedChar("漢"c))
+            Assert.False(validator.IsProhibitedChar("漢"c))
         Finally
             File.Move(table & ".bak", table)
         End Try
