@@ -1,12 +1,12 @@
 Public Class CGroupCounter
-    Dim m_GropuList As New CGroupList(Of String, String)
+    Dim m_GroupList As New CGroupList(Of String, String)
 
     Dim m_KeyTable As New Hashtable
 
 
     Public Function Add(ByVal key As String) As Integer ' return this key count
 
-        m_GropuList.Item(key).Add(key)
+        m_GroupList.Item(key).Add(key)
 
         ' The key stays in m_KeyTable after Clear, so Keys and Dump keep listing it once its count
         ' is cleared.
@@ -24,7 +24,7 @@ Public Class CGroupCounter
 
     Public Function Clear(ByVal target_key As String) As Boolean
 
-        m_GropuList.Item(target_key).Clear()
+        m_GroupList.Item(target_key).Clear()
         Return True
     End Function
 
@@ -41,7 +41,7 @@ Public Class CGroupCounter
         Return True
     End Function
     Public Function CountByKey(ByVal key As String) As Integer
-        Dim lis As List(Of String) = m_GropuList.Item(key)
+        Dim lis As List(Of String) = m_GroupList.Item(key)
 
         ' A missing list counts as zero.
         If lis Is Nothing Then
