@@ -310,20 +310,20 @@ Public Class CCheckFolderManager
         Dim title As String = GetAttrText(m_TargetNode, "title")
         Dim visible As String = GetAttrText(m_TargetNode, "visible")
 
-        Dim is_ckeced As Boolean = False
+        Dim is_checked As Boolean = False
         Dim result_jp_year As String = ""
         ' The root target is checked as a file, while dir_info targets below are checked as
         ' folders.
         Dim target_xml_path As String = env_source_folder_path & "\" & target
 
-        is_ckeced = File.Exists(target_xml_path)
+        is_checked = File.Exists(target_xml_path)
 
-        If is_ckeced Then
+        If is_checked Then
             result_jp_year = CMultiYearManager.GetJpYear(target_xml_path)
         End If
 
         ' The root entry uses its own target as its XML file name, and it has no parent.
-        Dim dirinfo As New CCheckFolderInfo(target, title, is_ckeced, target, result_jp_year, visible)
+        Dim dirinfo As New CCheckFolderInfo(target, title, is_checked, target, result_jp_year, visible)
         RegistTargetMap(target, dirinfo)
 
         If m_TargetNode IsNot Nothing Then
@@ -361,13 +361,13 @@ Public Class CCheckFolderManager
             ' Paths follow the XML nesting, so a nested dir_info describes a subfolder of its
             ' parent's folder.
             Dim target_dir_path As String = dir_path & "\" & target
-            Dim is_ckeced As Boolean = False
+            Dim is_checked As Boolean = False
             Dim result_jp_year As String = ""
             Dim alt_xml_file As String = ""
 
-            is_ckeced = IO.Directory.Exists(target_dir_path)
+            is_checked = IO.Directory.Exists(target_dir_path)
 
-            If is_ckeced Then
+            If is_checked Then
 
                 Dim target_xml_path As String = ""
 
@@ -395,7 +395,7 @@ Public Class CCheckFolderManager
                 result_jp_year = parent_jp_year
             End If
 
-            Dim dirinfo As New CCheckFolderInfo(target, title, is_ckeced, alt_xml_file, result_jp_year, visible)
+            Dim dirinfo As New CCheckFolderInfo(target, title, is_checked, alt_xml_file, result_jp_year, visible)
             ' The key is the parent's key (parent_target) plus this target. For example, "ICON" and
             ' "DRAWING" give "ICONDRAWING". A repeated key replaces the earlier entry.
             RegistTargetMap(parent_target & target, dirinfo)
