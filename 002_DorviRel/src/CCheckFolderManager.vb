@@ -144,7 +144,7 @@ Public Class CCheckFolderManager
     ''' <returns>チェックフォルダ情報</returns>
     Public Shared Function GetCheckFolderInfo(target_key As String) As CCheckFolderInfo
 
-        ' Keys are stored upper case by RegistTargetMap, so the direct lookup is case-insensitive
+        ' Keys are stored upper case by RegisterTargetMap, so the direct lookup is case-insensitive
         ' for the caller.
         Dim key As String = UCase(target_key)
         '指定のキーのチェックフォルダ情報があればそれを返す
@@ -324,7 +324,7 @@ Public Class CCheckFolderManager
 
         ' The root entry uses its own target as its XML file name, and it has no parent.
         Dim dirinfo As New CCheckFolderInfo(target, title, is_checked, target, result_jp_year, visible)
-        RegistTargetMap(target, dirinfo)
+        RegisterTargetMap(target, dirinfo)
 
         If m_TargetNode IsNot Nothing Then
             ' The traversal starts with an empty parent key. First-level folders get a parent only
@@ -398,11 +398,11 @@ Public Class CCheckFolderManager
             Dim dirinfo As New CCheckFolderInfo(target, title, is_checked, alt_xml_file, result_jp_year, visible)
             ' The key is the parent's key (parent_target) plus this target. For example, "ICON" and
             ' "DRAWING" give "ICONDRAWING". A repeated key replaces the earlier entry.
-            RegistTargetMap(parent_target & target, dirinfo)
+            RegisterTargetMap(parent_target & target, dirinfo)
 
             Dim parent_folder As CCheckFolderInfo = Nothing
 
-            ' The parent is found by its key, upper-cased as RegistTargetMap stores it.
+            ' The parent is found by its key, upper-cased as RegisterTargetMap stores it.
             If m_TargetTitleMap.TryGetValue(UCase(parent_target), parent_folder) Then
                 parent_folder.AddChild(dirinfo)
                 dirinfo.Parent = parent_folder
@@ -453,7 +453,7 @@ Public Class CCheckFolderManager
     ''' <param name="target">ターゲット番号</param>
     ''' <param name="check_folder_info">情報</param>
     ''' <returns>True</returns>
-    Private Shared Function RegistTargetMap(target As String, check_folder_info As CCheckFolderInfo) As Boolean
+    Private Shared Function RegisterTargetMap(target As String, check_folder_info As CCheckFolderInfo) As Boolean
 
         Try
             ' Item assignment replaces a duplicate key instead of throwing.
