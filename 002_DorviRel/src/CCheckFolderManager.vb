@@ -155,8 +155,8 @@ Public Class CCheckFolderManager
 
         '指定のキーのチェックフォルダ情報がない場合、対応するXML名で検索
         Dim target_xml_filename As String = target_key + ".XML"
-        For Each m_title As String In m_TargetTitleMap.Keys
-            check_folder_info = m_TargetTitleMap(m_title)
+        For Each map_key As String In m_TargetTitleMap.Keys
+            check_folder_info = m_TargetTitleMap(map_key)
             If check_folder_info.XmlFile = target_xml_filename Then
                 Return check_folder_info
             End If
@@ -474,8 +474,8 @@ Public Class CCheckFolderManager
     ''' <returns>常に True</returns>
     Private Shared Function SetEnable() As Boolean
 
-        For Each m_title As String In m_TargetTitleMap.Keys
-            Dim info As CCheckFolderInfo = m_TargetTitleMap(m_title)
+        For Each map_key As String In m_TargetTitleMap.Keys
+            Dim info As CCheckFolderInfo = m_TargetTitleMap(map_key)
             ' Enable starts as a copy of Checked. Code elsewhere may change it afterwards.
             info.Enable = info.Checked
         Next
@@ -492,9 +492,9 @@ Public Class CCheckFolderManager
     Public Shared Function IsAllDisable() As Boolean
 
         ' Returns True for an empty map. This throws if the map was never built.
-        For Each m_title As String In m_TargetTitleMap.Keys
+        For Each map_key As String In m_TargetTitleMap.Keys
 
-            If m_TargetTitleMap(m_title).Enable Then
+            If m_TargetTitleMap(map_key).Enable Then
 
                 Return False
             End If
@@ -557,12 +557,12 @@ Public Class CCheckFolderManager
                 Return False 'Dumpオープン失敗
             End If
 
-            For Each m_title As String In m_TargetTitleMap.Keys
+            For Each map_key As String In m_TargetTitleMap.Keys
 
-                Dim info As CCheckFolderInfo = m_TargetTitleMap(m_title)
+                Dim info As CCheckFolderInfo = m_TargetTitleMap(map_key)
 
                 writer.Write("target_key={0} target={1} title={2} checked={3} xml_file={4} jp_year={5} enable={6} visible={7} children_count={8}",
-                            m_title, info.Target, info.Title, info.Checked, info.XmlFile, info.JpYear, info.Enable, info.Visible, info.Children.Count)
+                            map_key, info.Target, info.Title, info.Checked, info.XmlFile, info.JpYear, info.Enable, info.Visible, info.Children.Count)
                 If info.Parent IsNot Nothing Then
                     writer.Write(" parent.target=" & info.Parent.Target)
                 End If
