@@ -74,9 +74,9 @@ Public Class CSelectFieldManager
 				Return (False)
 			End If
 
-			For Each force_node As System.Xml.XmlNode In file_node.ChildNodes
-				Dim xml_name As String = force_node.Attributes("Name").Value
-				Dim xml_checked As String = force_node.Attributes("Checked").Value
+			For Each field_node As System.Xml.XmlNode In file_node.ChildNodes
+				Dim xml_name As String = field_node.Attributes("Name").Value
+				Dim xml_checked As String = field_node.Attributes("Checked").Value
 				' Add throws on a duplicate Name under one entry; the Catch below then turns it
 				' into False. CBool reads the "True"/"False" text that Reflect writes.
 				m_Map.Add(xml_name, CBool(xml_checked))
@@ -149,15 +149,15 @@ Public Class CSelectFieldManager
 			For Each xml_name As String In selected_map.Keys
 				Dim xml_checked As Boolean = selected_map(xml_name)
 
-				Dim force_node As System.Xml.XmlNode = m_TargetDom.CreateElement("field_info")
+				Dim field_node As System.Xml.XmlNode = m_TargetDom.CreateElement("field_info")
 				attr1 = m_TargetDom.CreateAttribute("Name")
 				attr1.Value = xml_name
-				force_node.Attributes.Append(attr1)
+				field_node.Attributes.Append(attr1)
 				attr1 = m_TargetDom.CreateAttribute("Checked")
 				attr1.Value = xml_checked.ToString()
-				force_node.Attributes.Append(attr1)
+				field_node.Attributes.Append(attr1)
 
-				file_name_node.AppendChild(force_node)
+				file_name_node.AppendChild(field_node)
 			Next
 
 			Dim writer_setting As New System.Xml.XmlWriterSettings
