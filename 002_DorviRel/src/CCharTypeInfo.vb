@@ -21,7 +21,7 @@ Public Class CCharTypeInfo
 
     Public Enum CharEnable
         PROHIBIT_CHAR = 1
-        ARROW_CHAR = 2
+        ALLOW_CHAR = 2
     End Enum
 
     Dim m_Target As String = ""
@@ -339,7 +339,7 @@ Public Class CCharTypeInfo
                 m_HasProhibitChar = True
             Else
                 ' 入力可能文字の場合
-                m_CharEnableArray(target_index) = CharEnable.ARROW_CHAR
+                m_CharEnableArray(target_index) = CharEnable.ALLOW_CHAR
             End If
 
             target_index += 1
