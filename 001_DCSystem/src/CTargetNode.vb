@@ -236,7 +236,7 @@ Partial Public Class CTargetNode
             CLog.WriteLine(CLog.Level.Warning, "m_Value:" & m_Value)
         End If
 
-        If CCheckItemManager.SelectedMap(CCheckItemManager.ItemKind.ArrowChar) Then
+        If CCheckItemManager.SelectedMap(CCheckItemManager.ItemKind.AllowChar) Then
             ' 全角文字
             attr = rule_node.Attributes("Arrow2Byte")
             ' Only the text FALSE, in any case, forbids a character class, and a missing or

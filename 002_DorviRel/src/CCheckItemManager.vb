@@ -17,7 +17,7 @@ Public Class CCheckItemManager
         ＣＡＤファイルチェック           '5
         ＣＡＤ線種線色チェック           '6
         ' 呼出し元が使う名前（上の７項目の別名）
-        ArrowChar = 禁則文字チェック
+        AllowChar = 禁則文字チェック
         NotInput = 必須入力チェック
         RefFileCheck = ファイルの実在チェック : FILE_EXIST = ファイルの実在チェック : ParentFilename = ファイルの実在チェック
         Name = ネーミングルールチェック : FILE_NAME = ネーミングルールチェック : OTHERJIGYOUSHA_NAME = ネーミングルールチェック
