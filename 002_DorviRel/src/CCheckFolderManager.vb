@@ -349,9 +349,7 @@ Public Class CCheckFolderManager
     ''' <param name="parent_jp_year">親フォルダのJPYEAR</param>
     Private Shared Function TraverseDirInfo(dir_info_list As XmlNodeList, dir_path As String, parent_jp_year As String, parent_target As String) As Boolean
 
-        For Each obj As Object In dir_info_list
-
-            Dim dir_info As XmlNode = CType(obj, XmlNode)
+        For Each dir_info As XmlNode In dir_info_list
 
             Dim target As String = GetAttrText(dir_info, "target")
             Dim title As String = GetAttrText(dir_info, "title")
