@@ -206,14 +206,15 @@ Public Class CProxyManager
         Try
             Dim proxy As IWebProxy = WebRequest.DefaultWebProxy
             proxy.Credentials = CredentialCache.DefaultCredentials
+            Dim uri As Uri = New Uri("http://www.example.com")
 
             ' A proxy that bypasses the target (none is set) returns the target itself from GetProxy.
-            If proxy Is Nothing OrElse proxy.IsBypassed(New Uri("http://www.example.com")) Then
+            If proxy Is Nothing OrElse proxy.IsBypassed(uri) Then
                 CLog.WriteLine(CLog.Level.ERR_CRITICAL, "デフォルトブラウザのプロキシ情報は設定されていません。")
                 Return False
             Else
                 'Proxyを通じて各ドメインのアクセスをチェックする
-                Dim proxyUri As Uri = proxy.GetProxy(New Uri("http://www.example.com"))
+                Dim proxyUri As Uri = proxy.GetProxy(uri)
                 proxy_url = proxyUri.Host
                 proxy_port = proxyUri.Port.ToString()
             End If
